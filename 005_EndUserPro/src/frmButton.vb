@@ -66,7 +66,7 @@ Public Class frmButton
             ' Compares the list position with FunctionEnum values, so the row order of
             ' ButtonFunctions must match the enum order.
             Select Case cboFunction.SelectedIndex
-                Case Utils.FunctionEnum.FN_URL, Utils.FunctionEnum.FN_CONTACT_KEYBOARD, Utils.FunctionEnum.FN_PHONE_NUMBER
+                Case Utils.FunctionEnum.FN_DSS, Utils.FunctionEnum.FN_SPEED_DIAL
                     If txtData.Text = String.Empty Then
                         MsgBox(Strings.GetString("EXPANSION_DATA_REQUIRED"))
                         txtData.Focus()
@@ -116,7 +116,7 @@ Public Class frmButton
             ' ExpansionData set before the form is shown.
             If initialized Then txtData.Clear()
             Select Case cboFunction.SelectedIndex
-                Case Utils.FunctionEnum.FN_URL, Utils.FunctionEnum.FN_CONTACT_KEYBOARD, Utils.FunctionEnum.FN_PHONE_NUMBER
+                Case Utils.FunctionEnum.FN_DSS, Utils.FunctionEnum.FN_SPEED_DIAL
                     txtData.Enabled = True
                 Case Else
                     txtData.Enabled = False

@@ -1010,7 +1010,7 @@ Public Class frmMain
 
                         ' handle extension fields
                         Select Case j
-                            Case FunctionEnum.BridgeCall, FunctionEnum.ExtensionCall, FunctionEnum.TrunkCall
+                            Case FunctionEnum.FN_DSS, FunctionEnum.FN_SPEED_DIAL
                                 ' copy expansion data from phone
                                 Utils.ThisPhone.FunctionButtons(i - 1).ExpansionData = keys(i - 1).ExpansionData
                             Case Else

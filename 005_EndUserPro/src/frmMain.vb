@@ -471,6 +471,7 @@ Public Class frmMain
             If res = Windows.Forms.DialogResult.OK Then
                 If Not Utils.ThisPhone.Language = LanguageForm.Language Then
                     Utils.ThisPhone.Language = LanguageForm.Language
+                    Utils.ThisPhone.LanguageName = Strings.GetString(LanguageForm.Language.ToString())
                     If Not Utils.RunningOffline Then
                         Me.tmrOM.Stop()
                         Me.currentOM_State = OM_STATES.SET_LANGUAGE
@@ -805,8 +806,8 @@ Public Class frmMain
 
                     If loopCount = 100 Then
                         loopCount = 0
-                        Me.currentOM_State = OM_STATES.IDLE
                         MsgTxt = String.Format(Strings.GetString("OM_TIMEOUT"), Me.currentOM_State.ToString)
+                        Me.currentOM_State = OM_STATES.IDLE
                         MsgBox(MsgTxt)
                         Utils.Log(MsgTxt)
                         Me.AbortDownload()

@@ -1,16 +1,20 @@
+Imports System.Reflection
+Imports Microsoft.Win32
+
 ''' <summary>
 ''' A modal dialog blocks the test until it closes, so a test first starts a timer that answers it.
 ''' </summary>
 Friend Module Dialogs
 
     ''' <summary>
-    ''' Once a form of type T is shown, it is handed to answer.
+    ''' Once a form of type T (and of the type name given, for one that the library keeps to itself)
+    ''' is shown, it is handed to answer.
     ''' </summary>
-    Friend Sub WhenShown(Of T As Form)(ByVal answer As Action(Of T))
+    Friend Sub WhenShown(Of T As Form)(ByVal answer As Action(Of T), Optional ByVal typeName As String = Nothing)
         Dim timer As New Timer With {.Interval = 50}
         AddHandler timer.Tick,
             Sub()
-                Dim shown As T = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(f) f.Visible)
+                Dim shown As T = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(f) f.Visible AndAlso (typeName Is Nothing OrElse f.GetType().Name = typeName))
                 If shown IsNot Nothing Then
                     timer.Stop()
                     answer(shown)
@@ -19,4 +23,70 @@ Friend Module Dialogs
         timer.Start()
     End Sub
 
+    ''' <summary>
+    ''' Runs the message loop until done says so, for at most the seconds given.
+    ''' </summary>
+    Friend Function PumpUntil(ByVal done As Func(Of Boolean), Optional ByVal seconds As Integer = 10) As Boolean
+        Dim limit As DateTime = DateTime.Now.AddSeconds(seconds)
+        While Not done() AndAlso DateTime.Now < limit
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        End While
+        Return done()
+    End Function
+
+    Friend Function KeyLabel(ByVal main As frmMain, ByVal buttonNumber As Integer) As Control
+        Return main.phoneControl.Controls.Cast(Of Control)().FirstOrDefault(Function(c) Equals(c.Tag, buttonNumber))
+    End Function
+
+    Friend Sub RaiseOn(ByVal target As Control, ByVal method As String, ByVal args As EventArgs)
+        GetType(Control).GetMethod(method, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(target, New Object() {args})
+    End Sub
+
+    ''' <summary>
+    ''' Starts the program as a new user would: no saved settings, so Setup opens first, and an
+    ''' empty address answered Yes goes offline.
+    ''' </summary>
+    Friend Function StartOffline(ByVal boxes As MessageBoxes) As frmMain
+        Registry.CurrentUser.DeleteSubKeyTree(Constants.Constants.END_USER_PRO_SETTINGS_SUBKEY, False)
+        ' GetPreferences keeps an address that an earlier start read when none is saved.
+        Utils.IPAddress = String.Empty
+        Dim main As New frmMain
+        boxes.Answer = DialogResult.Yes
+        WhenShown(Of frmSetup)(Sub(f) f.btnOK.PerformClick())
+        main.Show()
+        boxes.Answer = DialogResult.OK
+        Return main
+    End Function
+
 End Module
+
+''' <summary>
+''' While it lives, answers every message box shown with Answer and keeps its text.
+''' </summary>
+Friend Class MessageBoxes
+    Implements IDisposable
+
+    Friend ReadOnly Texts As New List(Of String)
+    Friend Answer As DialogResult = DialogResult.OK
+    Private ReadOnly timer As New Timer With {.Interval = 50}
+
+    Friend Sub New()
+        AddHandler timer.Tick, AddressOf AnswerShown
+        timer.Start()
+    End Sub
+
+    Private Sub AnswerShown(ByVal sender As Object, ByVal e As EventArgs)
+        For Each box As Form In Application.OpenForms.Cast(Of Form)().ToList()
+            If box.GetType().Name = "MessageBoxForm" AndAlso box.Visible Then
+                Texts.Add(CStr(box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(box)))
+                box.DialogResult = Answer
+            End If
+        Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        timer.Dispose()
+    End Sub
+
+End Class

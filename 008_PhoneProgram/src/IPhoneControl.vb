@@ -7,7 +7,8 @@
 Public MustInherit Class IPhoneControl
     Inherits UserControl
 
-    Private Const KEY_WIDTH As Integer = 64
+    Private Const BODY_WIDTH As Integer = 300
+    Private Const KEY_WIDTH As Integer = 80
     Private Const KEY_HEIGHT As Integer = 20
     Private Const GAP As Integer = 6
     Private Const DISPLAY_HEIGHT As Integer = 3 * KEY_HEIGHT
@@ -24,8 +25,8 @@ Public MustInherit Class IPhoneControl
     Public Event BlfMouseLeaveEvent(ByVal sender As Object)
 
     ''' <summary>
-    ''' buttonCount keys stand in two columns below the display; with the add-on module the keys
-    ''' from 25 to addOnLast stand in columns of eight to the right.
+    ''' buttonCount keys stand in two columns below the display, right of the handset; with the
+    ''' add-on module the keys from 25 to addOnLast stand in columns of eight to the right.
     ''' </summary>
     Protected Sub New(ByVal buttonCount As Integer, ByVal withAddOnModule As Boolean, ByVal addOnLast As Integer)
         Dim rows As Integer = buttonCount \ 2
@@ -41,8 +42,8 @@ Public MustInherit Class IPhoneControl
             rows = Math.Max(rows, ADD_ON_ROWS)
         End If
 
-        Dim phoneWidth As Integer = GAP + columns * (KEY_WIDTH + GAP)
-        Dim lineWidth As Integer = 2 * KEY_WIDTH + GAP
+        Dim phoneWidth As Integer = BODY_WIDTH + GAP + columns * (KEY_WIDTH + GAP)
+        Dim lineWidth As Integer = BODY_WIDTH + 2 * KEY_WIDTH + GAP
         lblName.SetBounds(GAP, GAP, lineWidth, KEY_HEIGHT)
         lblText.SetBounds(GAP, GAP + KEY_HEIGHT, lineWidth, KEY_HEIGHT)
         lblTime.SetBounds(GAP, GAP + 2 * KEY_HEIGHT, lineWidth, KEY_HEIGHT)
@@ -64,7 +65,7 @@ Public MustInherit Class IPhoneControl
         key.BorderStyle = BorderStyle.FixedSingle
         key.TextAlign = ContentAlignment.MiddleCenter
         key.Tag = buttonNumber
-        key.SetBounds(GAP + column * (KEY_WIDTH + GAP), 2 * GAP + DISPLAY_HEIGHT + row * (KEY_HEIGHT + GAP), KEY_WIDTH, KEY_HEIGHT)
+        key.SetBounds(BODY_WIDTH + GAP + column * (KEY_WIDTH + GAP), 2 * GAP + DISPLAY_HEIGHT + row * (KEY_HEIGHT + GAP), KEY_WIDTH, KEY_HEIGHT)
         AddHandler key.DoubleClick, AddressOf Key_DoubleClick
         AddHandler key.MouseEnter, AddressOf Key_MouseEnter
         AddHandler key.MouseLeave, AddressOf Key_MouseLeave

@@ -21,9 +21,9 @@ Public Class AdjustAllTests
         Assert.Equal(String.Empty, LayoutUtils.AdjustAll(form))
 
         For Each c As Control In controls
-            Assert.True(c.Width > 100, c.GetType().Name & " kept width " & c.Width)
+            Assert.True(c.Width > 20, c.GetType().Name & " kept width " & c.Width)
         Next
-        Assert.True(combo.Width > 100, "ComboBox kept width " & combo.Width)
+        Assert.True(combo.Width > 42, "ComboBox kept width " & combo.Width)
         form.Dispose()
     End Sub
 

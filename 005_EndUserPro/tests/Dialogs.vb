@@ -39,6 +39,19 @@ Friend Module Dialogs
         Return main.phoneControl.Controls.Cast(Of Control)().FirstOrDefault(Function(c) Equals(c.Tag, buttonNumber))
     End Function
 
+    Friend Function Descendants(ByVal parent As Control) As IEnumerable(Of Control)
+        Return parent.Controls.Cast(Of Control)().SelectMany(Function(c) {c}.Concat(Descendants(c)))
+    End Function
+
+    Friend Sub ChooseFile(ByVal fileName As String)
+        WhenShown(Of Form)(
+            Sub(dialog)
+                Dim controls As IEnumerable(Of Control) = Descendants(dialog).ToList()
+                controls.OfType(Of ComboBox)().First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.DropDownStyle = ComboBoxStyle.DropDown).Text = fileName
+                controls.OfType(Of Button)().First(Function(b) b.Text = "Save" OrElse b.Text = "Open").PerformClick()
+            End Sub, "DialogForm")
+    End Sub
+
     Friend Sub RaiseOn(ByVal target As Control, ByVal method As String, ByVal args As EventArgs)
         GetType(Control).GetMethod(method, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(target, New Object() {args})
     End Sub
@@ -58,6 +71,34 @@ Friend Module Dialogs
         boxes.Answer = DialogResult.OK
         Return main
     End Function
+
+    ''' <summary>
+    ''' Starts the program with saved settings that point at the CygnusOM stand-in on this machine,
+    ''' working on a copy of its data, and waits until the download has ended. Returns the copy.
+    ''' </summary>
+    Friend Function StartOnline(ByVal boxes As MessageBoxes, ByVal password As String, ByRef main As frmMain) As String
+        Dim data As String = IO.Path.Combine(IO.Path.GetTempPath(), IO.Path.GetRandomFileName())
+        IO.File.Copy(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "cygnus.txt"), data)
+        Environment.SetEnvironmentVariable("CYGNUS_OM_DATA", data)
+        Dim key As RegistryKey = Registry.CurrentUser.CreateSubKey(Constants.Constants.END_USER_PRO_SETTINGS_SUBKEY)
+        For Each setting As String() In {({"CPUIP", "127.0.0.1"}), ({"Port", "8010"}), ({"Extension", "201"}), ({"User ID", "201"}), ({"Password", password}), ({"OM_DEST_KEY", "4"})}
+            key.SetValue(setting(0), setting(1))
+        Next
+        key.Close()
+        Utils.RunningOffline = False
+        main = New frmMain
+        main.Show()
+        WaitIdle(main)
+        Return data
+    End Function
+
+    ''' <summary>
+    ''' Runs the message loop until frmMain's exchange with the telephone system has ended.
+    ''' </summary>
+    Friend Sub WaitIdle(ByVal main As frmMain)
+        Dim state As FieldInfo = GetType(frmMain).GetField("currentOM_State", BindingFlags.NonPublic Or BindingFlags.Instance)
+        Assert.True(PumpUntil(Function() state.GetValue(main).ToString() = "IDLE" AndAlso Not main.tmrOM.Enabled))
+    End Sub
 
 End Module
 
@@ -88,5 +129,25 @@ Friend Class MessageBoxes
     Public Sub Dispose() Implements IDisposable.Dispose
         timer.Dispose()
     End Sub
+
+End Class
+
+''' <summary>
+''' A test of the program's main window: the window it starts and the message boxes it answers.
+''' </summary>
+Public MustInherit Class ProgramTest
+    Implements IDisposable
+
+    Friend ReadOnly boxes As New MessageBoxes()
+    Friend main As frmMain
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If main IsNot Nothing Then main.Dispose()
+        boxes.Dispose()
+    End Sub
+
+    Friend Function DisplayText() As String
+        Return String.Join("|", main.phoneControl.Controls.Cast(Of Control)().Where(Function(c) c.Tag Is Nothing).Select(Function(c) c.Text))
+    End Function
 
 End Class

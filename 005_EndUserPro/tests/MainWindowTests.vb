@@ -3,19 +3,7 @@ Imports System.Reflection
 Imports Microsoft.Win32
 
 Public Class MainWindowTests
-    Implements IDisposable
-
-    Private ReadOnly boxes As New MessageBoxes()
-    Private main As frmMain
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        If main IsNot Nothing Then main.Dispose()
-        boxes.Dispose()
-    End Sub
-
-    Private Function DisplayText() As String
-        Return String.Join("|", main.phoneControl.Controls.Cast(Of Control)().Where(Function(c) c.Tag Is Nothing).Select(Function(c) c.Text))
-    End Function
+    Inherits ProgramTest
 
     <Fact>
     Public Sub Start_WithoutSettings_OpensSetupFirstThenShowsTheOfflinePhone()
@@ -155,19 +143,6 @@ Public Class MainWindowTests
         Assert.Contains("Alice", DisplayText())
         Assert.Equal(Utils.LanguageEnum.L_GERMAN, Utils.ThisPhone.Language)
         Assert.Equal("German", Utils.ThisPhone.LanguageName)
-    End Sub
-
-    Private Shared Function Descendants(ByVal parent As Control) As IEnumerable(Of Control)
-        Return parent.Controls.Cast(Of Control)().SelectMany(Function(c) {c}.Concat(Descendants(c)))
-    End Function
-
-    Private Shared Sub ChooseFile(ByVal fileName As String)
-        WhenShown(Of Form)(
-            Sub(dialog)
-                Dim controls As IEnumerable(Of Control) = Descendants(dialog).ToList()
-                controls.OfType(Of ComboBox)().First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.DropDownStyle = ComboBoxStyle.DropDown).Text = fileName
-                controls.OfType(Of Button)().First(Function(b) b.Text = "Save" OrElse b.Text = "Open").PerformClick()
-            End Sub, "DialogForm")
     End Sub
 
     <Fact>

@@ -611,7 +611,7 @@ namespace OandM
                 }
                 Marshal.StructureToPtr(item, data, true);
                 // Steps the write pointer by one packed item.
-                data = new IntPtr(data.ToInt32() + size);
+                data = new IntPtr(data.ToInt64() + size);
             }
             int rc = OM_SetProgrammableFunctionKey(mySetCallback, extNo, ptr, count);
             Marshal.FreeHGlobal(ptr);
@@ -648,7 +648,7 @@ namespace OandM
                     ptrData = Encoding.UTF8.GetBytes(msgs[loop].TxtData);
                     ptrData.CopyTo(item.TxtData, 0);
                     Marshal.StructureToPtr(item, data, true);
-                    data = new IntPtr(data.ToInt32() + size);
+                    data = new IntPtr(data.ToInt64() + size);
                 }
                 rc = OM_SetTextMessagesSetup(mySetCallback, ptr, count);
                 Marshal.FreeHGlobal(ptr);
@@ -706,7 +706,7 @@ namespace OandM
                     numData.CopyTo(item.FunctionNo, 0);
                 }
                 Marshal.StructureToPtr(item, data, true);
-                data = new IntPtr(data.ToInt32() + size);
+                data = new IntPtr(data.ToInt64() + size);
             }
             uint dss = Convert.ToUInt32(dssNo);
             int rc = OM_SetDSSKeyAssignment(mySetCallback, dss, ptr, count);
@@ -740,7 +740,7 @@ namespace OandM
                 item.ACDGroupNo = modes[loop].ACDGroupNo;
                 item.Mode = modes[loop].Mode;
                 Marshal.StructureToPtr(item, data, true);
-                data = new IntPtr(data.ToInt32() + size);
+                data = new IntPtr(data.ToInt64() + size);
             }
             int rc = OM_SetACDAgentExtForACDGrp(mySetCallback, ext, ptr, count);
             Marshal.FreeHGlobal(ptr);
@@ -770,7 +770,7 @@ namespace OandM
                 item.NightAnnouncement = modes[loop].NightAnnouncement;
                 item.PriorityData = modes[loop].PriorityData;
                 Marshal.StructureToPtr(item, data, true);
-                data = new IntPtr(data.ToInt32() + size);
+                data = new IntPtr(data.ToInt64() + size);
             }
             uint iRingGrp = Convert.ToUInt32(ringGroup);
             int rc = OM_SetIncomingGrpForACDGrp(mySetCallback, iRingGrp, ptr, count);
@@ -804,7 +804,7 @@ namespace OandM
                 item.OprMode = modes[loop].Mode;
                 item.OprGrpNo = modes[loop].GroupNo;
                 Marshal.StructureToPtr(item, data, true);
-                data = new IntPtr(data.ToInt32() + size);
+                data = new IntPtr(data.ToInt64() + size);
             }
             int rc = OM_SetNightModeSwitching(mySetCallback, ptr, count);
             Marshal.FreeHGlobal(ptr);
@@ -837,7 +837,7 @@ namespace OandM
                 numData = Encoding.UTF8.GetBytes(modes[loop].Number);
                 numData.CopyTo(item.TransNo, 0);
                 Marshal.StructureToPtr(item, data, true);
-                data = new IntPtr(data.ToInt32() + size);
+                data = new IntPtr(data.ToInt64() + size);
             }
             int rc = OM_SetCallForward(mySetCallback, ext, ptr, count);
             Marshal.FreeHGlobal(ptr);
@@ -871,7 +871,7 @@ namespace OandM
                 numData = Encoding.UTF8.GetBytes(numbers[loop]);
                 numData.CopyTo(item.Data, 0);
                 Marshal.StructureToPtr(item, data, true);
-                data = new IntPtr(data.ToInt32() + size);
+                data = new IntPtr(data.ToInt64() + size);
             }
             int rc = OM_SetFollowMe(mySetCallback, ext, onOff,ptr, count);
             Marshal.FreeHGlobal(ptr);
@@ -963,7 +963,7 @@ namespace OandM
                         def.ProgNo = ps;
                         def.ServiceCode = ss;
                         codes.Add(def);
-                        ptr = new IntPtr(ptr.ToInt32() + size);
+                        ptr = new IntPtr(ptr.ToInt64() + size);
                     }
                 }
                 else
@@ -1002,7 +1002,7 @@ namespace OandM
                     {
                         trunk = Marshal.ReadInt32(data);
                         trnks[loop] = trunk;
-                        data = new IntPtr(data.ToInt32() + 4);
+                        data = new IntPtr(data.ToInt64() + 4);
                     }
                 }
                 else
@@ -1041,7 +1041,7 @@ namespace OandM
                         {
                             exts.Add(ext);
                         }
-                        data = new IntPtr(data.ToInt32() + 9);
+                        data = new IntPtr(data.ToInt64() + 9);
                     }
                 }
                 else
@@ -1081,7 +1081,7 @@ namespace OandM
                         {
                             exts.Add(ext);
                         }
-                        data = new IntPtr(data.ToInt32() + 9);
+                        data = new IntPtr(data.ToInt64() + 9);
                     }
                 }
                 else
@@ -1122,7 +1122,7 @@ namespace OandM
                         def.Name = GetString(item.Name);
                         def.NameFullChar = GetString(item.NameFullChar);
                         names.Add(def);
-                        data = new IntPtr(data.ToInt32() + size);
+                        data = new IntPtr(data.ToInt64() + size);
                     }
                 }
                 else
@@ -1190,7 +1190,7 @@ namespace OandM
                         def.FunctionNo = GetString(baNo);
                         def.ExpansionData = GetString(baData);
                         keys.Add(def);
-                        data = new IntPtr(data.ToInt32() + size);
+                        data = new IntPtr(data.ToInt64() + size);
                     }
                 }
                 else
@@ -1232,7 +1232,7 @@ namespace OandM
                         def.TxtNo = txtNo;
                         def.TxtData = GetString(baText);
                         texts.Add(def);
-                        data = new IntPtr(data.ToInt32() + size);
+                        data = new IntPtr(data.ToInt64() + size);
                     }
                 }
                 else
@@ -1280,7 +1280,7 @@ namespace OandM
                         def.FunctionNo = GetString(baNo);
                         def.ExpansionData = GetString(baData);
                         keys.Add(def);
-                        data = new IntPtr(data.ToInt32() + size);
+                        data = new IntPtr(data.ToInt64() + size);
                     }
                 }
                 else
@@ -1317,7 +1317,7 @@ namespace OandM
                         // The flags array is handed over as read, without copying or decoding.
                         def.flags = item.flags;
                         agents.Add(def);
-                        data = new IntPtr(data.ToInt32() + size);
+                        data = new IntPtr(data.ToInt64() + size);
                     }
                 }
                 else
@@ -1359,7 +1359,7 @@ namespace OandM
                         def.ACDGroupNo = item.ACDGroupNo;
                         def.Mode = item.Mode;
                         agents.Add(def);
-                        data = new IntPtr(data.ToInt32() + size);
+                        data = new IntPtr(data.ToInt64() + size);
                     }
                 }
                 else
@@ -1401,7 +1401,7 @@ namespace OandM
                         def.NightAnnouncement = item.NightAnnouncement;
                         def.PriorityData = item.PriorityData;
                         rings.Add(def);
-                        data = new IntPtr(data.ToInt32() + size);
+                        data = new IntPtr(data.ToInt64() + size);
                     }
                 }
                 else
@@ -1465,7 +1465,7 @@ namespace OandM
                         def.GroupNo = item.OprGrpNo;
                         def.Mode = item.OprMode;
                         opModes.Add(def);
-                        data = new IntPtr(data.ToInt32() + size);
+                        data = new IntPtr(data.ToInt64() + size);
                     }
                 }
                 else
@@ -1502,7 +1502,7 @@ namespace OandM
                         def.Condition = item.TransContents;
                         def.Number = GetString(item.TransNo);
                         fwds.Add(def);
-                        data = new IntPtr(data.ToInt32() + size);
+                        data = new IntPtr(data.ToInt64() + size);
                     }
                 }
                 else
@@ -1540,7 +1540,7 @@ namespace OandM
                     {
                         num = Marshal.PtrToStringAuto(data);
                         fms.Add(num);
-                        data = new IntPtr(data.ToInt32() + size);
+                        data = new IntPtr(data.ToInt64() + size);
                     }
                 }
                 else

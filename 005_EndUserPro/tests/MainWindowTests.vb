@@ -223,4 +223,28 @@ Public Class MainWindowTests
         Assert.Equal("IDLE", state.GetValue(main).ToString())
     End Sub
 
+    <Fact>
+    Public Sub HelpContents_FindsTheProgramAssociatedWithTheHelpFile()
+        main = StartOffline(boxes)
+        Assert.Equal("", Utils.HelpEngine)
+        main.mnuHelp_Contents.PerformClick()
+        Assert.Equal("No Help engine found.", boxes.Texts.Last())
+
+        Dim folder As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+        Directory.CreateDirectory(folder)
+        Directory.SetCurrentDirectory(folder)
+        File.WriteAllText(Path.Combine(folder, "End User Pro.chm"), "")
+        Utils.Initialize()
+        Assert.Equal("", Utils.HelpEngine)
+
+        Dim associations As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "associations.txt")
+        File.WriteAllText(associations, "chm=/usr/bin/help-viewer" & vbLf)
+        Try
+            Utils.Initialize()
+            Assert.Equal("/usr/bin/help-viewer", Utils.HelpEngine)
+        Finally
+            File.WriteAllText(associations, "")
+        End Try
+    End Sub
+
 End Class

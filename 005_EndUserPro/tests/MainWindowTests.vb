@@ -247,4 +247,31 @@ Public Class MainWindowTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub Strings_ComeFromTheProgramFolderAndTheCultureNamed()
+        Dim folder As String = AppDomain.CurrentDomain.BaseDirectory
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentUICulture
+        Dim settings As RegistryKey = Registry.LocalMachine.CreateSubKey(Constants.Constants.END_USER_PRO_SETTINGS_SUBKEY)
+        File.WriteAllLines(Path.Combine(folder, "Strings.txt"), {"VERSION=Ausgabe: "})
+        Directory.CreateDirectory(Path.Combine(folder, "fr"))
+        File.WriteAllLines(Path.Combine(folder, "fr", "Strings.txt"), {"OFFLINE=  (Hors ligne)"})
+        settings.SetValue("CULTURE", "fr-FR")
+        Try
+            main = StartOffline(boxes)
+
+            Assert.Equal("End User Pro (Hors ligne)", main.Text)
+            Assert.Equal("Ausgabe: ", Strings.GetString("VERSION"))
+            Assert.Equal(" (Online)", Strings.GetString("ONLINE"))
+            Assert.True(File.Exists(Path.Combine(folder, "Strings.xml")))
+        Finally
+            settings.DeleteValue("CULTURE")
+            File.Delete(Path.Combine(folder, "Strings.txt"))
+            File.Delete(Path.Combine(folder, "Strings.xml"))
+            Directory.Delete(Path.Combine(folder, "fr"), True)
+            Threading.Thread.CurrentThread.CurrentUICulture = culture
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+            Strings.Initialize("Strings", folder)
+        End Try
+    End Sub
+
 End Class

@@ -156,6 +156,35 @@ namespace Localization
             }
         }
 
+        /// <summary>
+        /// Lets the base class's lookups find the sets loaded here, which it no longer reads from
+        /// ResourceSets: with tryParents the culture and then its parents are tried in turn, each
+        /// loaded first when it has not been tried yet. As in the base class, a search through the
+        /// parents that finds no set at all throws MissingManifestResourceException.
+        /// </summary>
+        protected override ResourceSet InternalGetResourceSet(CultureInfo culture, bool createIfNotExists, bool tryParents)
+        {
+            for (CultureInfo c = culture; ; c = c.Parent)
+            {
+                if (createIfNotExists && !HasResourceSet(c) && !missingCultures.Contains(c.Name))
+                {
+                    LoadResourceSet(c);
+                }
+                if (HasResourceSet(c))
+                {
+                    return (ResourceSet)this.ResourceSets[c];
+                }
+                if (!tryParents)
+                {
+                    return null;
+                }
+                if (c.Equals(CultureInfo.InvariantCulture))
+                {
+                    throw new MissingManifestResourceException("No " + resName + " resources in " + basePath);
+                }
+            }
+        }
+
         public bool HasResourceSet(CultureInfo culture)
         {
             return this.ResourceSets.ContainsKey(culture);

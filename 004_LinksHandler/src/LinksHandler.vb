@@ -46,8 +46,9 @@ Public Class LinksHandler
                 SubKey = Installerlinks.GetSubKeyNames
                 For iCount = 0 To Installerlinks.SubKeyCount - 1
                     ' The calling application passes its own subkey name here to leave itself out
-                    ' of the list.
-                    If SubKey(iCount) = parentApp Then
+                    ' of the list. Key names are compared without regard to case, as the registry
+                    ' treats them.
+                    If String.Compare(SubKey(iCount), parentApp, True) = 0 Then
                         Continue For
                     End If
                     CurrentKey = Registry.LocalMachine.OpenSubKey("software\CALTETIX\CALTETIXInstaller\Links\" & SubKey(iCount), False)
@@ -127,7 +128,7 @@ Public Class LinksHandler
                 CurrentKey = Nothing
                 SubKey = Installerlinks.GetSubKeyNames
                 For iCount = 0 To Installerlinks.SubKeyCount - 1
-                    If SubKey(iCount) = parentApp Then
+                    If String.Compare(SubKey(iCount), parentApp, True) = 0 Then
                         Continue For
                     End If
                     CurrentKey = Registry.LocalMachine.OpenSubKey("software\CALTETIX\CALTETIXInstaller\Links\" & SubKey(iCount), False)

@@ -274,4 +274,63 @@ Public Class MainWindowTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub LinksMenu_ListsTheInstalledToolsAndStartsThem()
+        Const LINKS As String = "software\CALTETIX\CALTETIXInstaller\Links"
+        Dim folder As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+        Directory.CreateDirectory(folder)
+        Dim script As String = Path.Combine(folder, "Report.sh")
+        File.WriteAllText(script, "#!/bin/sh" & vbLf & "touch """ & folder & "/started""" & vbLf)
+        Process.Start("chmod", "+x """ & script & """").WaitForExit()
+        Dim icon As String = Path.Combine(folder, "Report.ico")
+        Using stream As New FileStream(icon, FileMode.Create)
+            Drawing.SystemIcons.Application.Save(stream)
+        End Using
+        Registry.LocalMachine.DeleteSubKeyTree(LINKS, False)
+        Dim report As RegistryKey = Registry.LocalMachine.CreateSubKey(LINKS & "\Report")
+        report.SetValue("Shortcut", script)
+        report.SetValue("IconPath", icon)
+        Registry.LocalMachine.CreateSubKey(LINKS & "\Dialer").SetValue("Shortcut", Path.Combine(folder, "Dialer.sh"))
+        Registry.LocalMachine.CreateSubKey(LINKS & "\End User Pro").SetValue("Shortcut", Path.Combine(folder, "EndUserPro.exe"))
+        Try
+            main = StartOffline(boxes)
+            Dim items As ToolStripItem() = main.mnuLinks.DropDownItems.Cast(Of ToolStripItem)().OrderBy(Function(i) i.Text).ToArray()
+
+            Assert.Equal({"Dialer", "Report"}, items.Select(Function(i) i.Text))
+            Assert.NotNull(items(1).Image)
+            items(1).PerformClick()
+            Assert.True(PumpUntil(Function() File.Exists(Path.Combine(folder, "started"))))
+        Finally
+            Registry.LocalMachine.DeleteSubKeyTree(LINKS, False)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Print_PrintsTheTemplateOfThePhoneShown()
+        Dim printed As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "PDF")
+        Dim before As Integer = If(Directory.Exists(printed), Directory.GetFiles(printed, "*.pdf").Length, 0)
+        main = StartOffline(boxes)
+        Utils.ThisPhone.Extension = "201"
+        Utils.ThisPhone.FunctionButtons(2).FunctionCode = "03"
+        Utils.ThisPhone.FunctionButtons(2).FunctionName = "Do Not Disturb"
+        WhenShown(Of Form)(Sub(dialog) dialog.AcceptButton.PerformClick(), "DialogForm")
+        main.mnuFile_Print.PerformClick()
+
+        ' The printer writes the PDF in steps; its text is read until the template is there.
+        Dim template As String = String.Empty
+        Assert.True(PumpUntil(
+            Function()
+                If Not Directory.Exists(printed) OrElse Directory.GetFiles(printed, "*.pdf").Length = before Then Return False
+                Dim pdf As String = Directory.GetFiles(printed, "*.pdf").OrderBy(Function(f) File.GetLastWriteTime(f)).Last()
+                Dim text As New Process With {.StartInfo = New ProcessStartInfo("pdftotext", """" & pdf & """ -") With {.UseShellExecute = False, .RedirectStandardOutput = True}}
+                text.Start()
+                template = text.StandardOutput.ReadToEnd()
+                Return template.Contains("Button 24:")
+            End Function, 30))
+        Assert.Contains("24 button phone", template)
+        Assert.Contains("Extension: 201", template)
+        Assert.Contains("Button 3: Do Not Disturb", template)
+        Assert.Contains("Button 24:", template)
+    End Sub
+
 End Class

@@ -106,7 +106,7 @@ namespace Localization
 
         /// <summary>
         /// XML takes priority over text. A culture found in neither format is recorded as missing,
-        /// and the base class is asked to resolve it instead.
+        /// so that InternalGetResourceSet does not try it again.
         /// </summary>
         public void LoadResourceSet(CultureInfo culture)
         {

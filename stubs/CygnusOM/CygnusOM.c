@@ -429,27 +429,20 @@ int OM_SetMyTextMessages(void *cb, const char *ext, unsigned no, const char *dat
  * out of range. key is the extension or number the items belong to. */
 typedef int (*store_fn)(const unsigned char *item, const char *key);
 
-static int store_key(const unsigned char *p, const char *ext)
+/* A function or DSS key, numbered 1 to max: it replaces the key of that number. */
+static int store_button(const unsigned char *p, const char *type, const char *key, unsigned max)
 {
     char b[16], f[8], x[32], nm[136];
-    if (u32(p) < 1 || u32(p) > 48) return 0;
+    if (u32(p) < 1 || u32(p) > max) return 0;
     itoa_(u32(p), b);
     for (int i = 0; i < nrec; i++)
-        if (matches(&recs[i], "key", ext) && !strcmp(recs[i].f[2], b)) recs[i--] = recs[--nrec];
-    add(6, "key", ext, b, get(p + 4, 4, f), get(p + 8, 25, x), get(p + 33, 128, nm));
+        if (matches(&recs[i], type, key) && !strcmp(recs[i].f[2], b)) recs[i--] = recs[--nrec];
+    add(6, type, key, b, get(p + 4, 4, f), get(p + 8, 25, x), get(p + 33, 128, nm));
     return 1;
 }
 
-static int store_dss(const unsigned char *p, const char *console)
-{
-    char b[16], f[8], x[32], nm[136];
-    if (u32(p) < 1 || u32(p) > 60) return 0;
-    itoa_(u32(p), b);
-    for (int i = 0; i < nrec; i++)
-        if (matches(&recs[i], "dss", console) && !strcmp(recs[i].f[2], b)) recs[i--] = recs[--nrec];
-    add(6, "dss", console, b, get(p + 4, 4, f), get(p + 8, 25, x), get(p + 33, 128, nm));
-    return 1;
-}
+static int store_key(const unsigned char *p, const char *ext) { return store_button(p, "key", ext, 48); }
+static int store_dss(const unsigned char *p, const char *console) { return store_button(p, "dss", console, 60); }
 
 static int store_text(const unsigned char *p, const char *unused)
 {

@@ -901,6 +901,9 @@ Public Class frmMain
                         Case OM_STATES.WAIT_UPLOAD_NAME
                             Me.currentOM_State = OM_STATES.UPLOAD_FUNCTIONS
                             Me.tmrOM.Start()
+                        Case OM_STATES.WAIT_UPLOAD_FUNCTIONS
+                            Me.currentOM_State = OM_STATES.IDLE
+                            Me.RefreshPhone()
                         Case Else
                             Me.currentOM_State = OM_STATES.IDLE
                     End Select

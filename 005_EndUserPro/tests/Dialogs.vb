@@ -52,6 +52,17 @@ Friend Module Dialogs
             End Sub, "DialogForm")
     End Sub
 
+    ''' <summary>
+    ''' Closes the day's log file that Utils.Initialize opened, as the next start opens it again, and
+    ''' drops the logger: a closed one would go on writing to its closed file without end.
+    ''' </summary>
+    Friend Sub CloseLog()
+        Dim field As FieldInfo = GetType(Utils).GetField("myLogger", BindingFlags.NonPublic Or BindingFlags.Static)
+        Dim logger As AppLogger.Logger = CType(field.GetValue(Nothing), AppLogger.Logger)
+        If logger IsNot Nothing Then logger.Close()
+        field.SetValue(Nothing, Nothing)
+    End Sub
+
     Friend Sub RaiseOn(ByVal target As Control, ByVal method As String, ByVal args As EventArgs)
         GetType(Control).GetMethod(method, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(target, New Object() {args})
     End Sub
@@ -140,10 +151,15 @@ Public MustInherit Class ProgramTest
 
     Friend ReadOnly boxes As New MessageBoxes()
     Friend main As frmMain
+    Private ReadOnly registryCopies As RegistryCopy() = {New RegistryCopy(Registry.CurrentUser, "Software\CALTETIX"), New RegistryCopy(Registry.LocalMachine, "Software\CALTETIX")}
 
     Public Sub Dispose() Implements IDisposable.Dispose
         If main IsNot Nothing Then main.Dispose()
+        CloseLog()
         boxes.Dispose()
+        For Each copy As RegistryCopy In registryCopies
+            copy.Restore()
+        Next
     End Sub
 
     Friend Function DisplayText() As String

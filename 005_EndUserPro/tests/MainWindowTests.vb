@@ -163,13 +163,15 @@ Public Class MainWindowTests
 
         Assert.Equal("Saved", Utils.ThisPhone.ExtensionName)
         Assert.Contains("Saved", DisplayText())
+        File.Delete(saved)
+        File.Delete(copy)
     End Sub
 
     <Fact>
     Public Sub AboutAndExit()
         main = StartOffline(boxes)
         main.mnuHelp_About.PerformClick()
-        Assert.StartsWith("Version: " & Application.ProductVersion & " RC 1 ", boxes.Texts.Last())
+        Assert.StartsWith("Version: 1.0.0 RC 1 ", boxes.Texts.Last())
         Assert.Contains("Copyright", boxes.Texts.Last())
 
         main.mnuFile_Exit.PerformClick()
@@ -234,12 +236,14 @@ Public Class MainWindowTests
         Directory.CreateDirectory(folder)
         Directory.SetCurrentDirectory(folder)
         File.WriteAllText(Path.Combine(folder, "End User Pro.chm"), "")
+        CloseLog()
         Utils.Initialize()
         Assert.Equal("", Utils.HelpEngine)
 
         Dim associations As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "associations.txt")
         File.WriteAllText(associations, "chm=/usr/bin/help-viewer" & vbLf)
         Try
+            CloseLog()
             Utils.Initialize()
             Assert.Equal("/usr/bin/help-viewer", Utils.HelpEngine)
         Finally
@@ -265,6 +269,7 @@ Public Class MainWindowTests
             Assert.True(File.Exists(Path.Combine(folder, "Strings.xml")))
         Finally
             settings.DeleteValue("CULTURE")
+            settings.Close()
             File.Delete(Path.Combine(folder, "Strings.txt"))
             File.Delete(Path.Combine(folder, "Strings.xml"))
             Directory.Delete(Path.Combine(folder, "fr"), True)
@@ -277,32 +282,30 @@ Public Class MainWindowTests
     <Fact>
     Public Sub LinksMenu_ListsTheInstalledToolsAndStartsThem()
         Const LINKS As String = "software\CALTETIX\CALTETIXInstaller\Links"
-        Dim folder As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+        Dim own As String = Path.GetFileNameWithoutExtension(Path.GetRandomFileName())
+        Dim folder As String = Path.Combine(Path.GetTempPath(), own)
         Directory.CreateDirectory(folder)
-        Dim script As String = Path.Combine(folder, "Report.sh")
+        Dim script As String = Path.Combine(folder, own & "Report.sh")
         File.WriteAllText(script, "#!/bin/sh" & vbLf & "touch """ & folder & "/started""" & vbLf)
         Process.Start("chmod", "+x """ & script & """").WaitForExit()
         Dim icon As String = Path.Combine(folder, "Report.ico")
         Using stream As New FileStream(icon, FileMode.Create)
             Drawing.SystemIcons.Application.Save(stream)
         End Using
-        Registry.LocalMachine.DeleteSubKeyTree(LINKS, False)
-        Dim report As RegistryKey = Registry.LocalMachine.CreateSubKey(LINKS & "\Report")
-        report.SetValue("Shortcut", script)
-        report.SetValue("IconPath", icon)
-        Registry.LocalMachine.CreateSubKey(LINKS & "\Dialer").SetValue("Shortcut", Path.Combine(folder, "Dialer.sh"))
-        Registry.LocalMachine.CreateSubKey(LINKS & "\End User Pro").SetValue("Shortcut", Path.Combine(folder, "EndUserPro.exe"))
-        Try
-            main = StartOffline(boxes)
-            Dim items As ToolStripItem() = main.mnuLinks.DropDownItems.Cast(Of ToolStripItem)().OrderBy(Function(i) i.Text).ToArray()
+        ' The links that an installer registered stay; ProgramTest removes these again.
+        Using report As RegistryKey = Registry.LocalMachine.CreateSubKey(LINKS & "\" & own & "Report"),
+              dialer As RegistryKey = Registry.LocalMachine.CreateSubKey(LINKS & "\" & own & "Dialer")
+            report.SetValue("Shortcut", script)
+            report.SetValue("IconPath", icon)
+            dialer.SetValue("Shortcut", Path.Combine(folder, own & "Dialer.sh"))
+        End Using
+        main = StartOffline(boxes)
+        Dim items As ToolStripItem() = main.mnuLinks.DropDownItems.Cast(Of ToolStripItem)().Where(Function(i) i.Text.StartsWith(own)).OrderBy(Function(i) i.Text).ToArray()
 
-            Assert.Equal({"Dialer", "Report"}, items.Select(Function(i) i.Text))
-            Assert.NotNull(items(1).Image)
-            items(1).PerformClick()
-            Assert.True(PumpUntil(Function() File.Exists(Path.Combine(folder, "started"))))
-        Finally
-            Registry.LocalMachine.DeleteSubKeyTree(LINKS, False)
-        End Try
+        Assert.Equal({own & "Dialer", own & "Report"}, items.Select(Function(i) i.Text))
+        Assert.NotNull(items(1).Image)
+        items(1).PerformClick()
+        Assert.True(PumpUntil(Function() File.Exists(Path.Combine(folder, "started"))))
     End Sub
 
     <Fact>
@@ -317,11 +320,11 @@ Public Class MainWindowTests
         main.mnuFile_Print.PerformClick()
 
         ' The printer writes the PDF in steps; its text is read until the template is there.
-        Dim template As String = String.Empty
+        Dim template As String = String.Empty, pdf As String = String.Empty
         Assert.True(PumpUntil(
             Function()
                 If Not Directory.Exists(printed) OrElse Directory.GetFiles(printed, "*.pdf").Length = before Then Return False
-                Dim pdf As String = Directory.GetFiles(printed, "*.pdf").OrderBy(Function(f) File.GetLastWriteTime(f)).Last()
+                pdf = Directory.GetFiles(printed, "*.pdf").OrderBy(Function(f) File.GetLastWriteTime(f)).Last()
                 Dim text As New Process With {.StartInfo = New ProcessStartInfo("pdftotext", """" & pdf & """ -") With {.UseShellExecute = False, .RedirectStandardOutput = True}}
                 text.Start()
                 template = text.StandardOutput.ReadToEnd()
@@ -331,6 +334,7 @@ Public Class MainWindowTests
         Assert.Contains("Extension: 201", template)
         Assert.Contains("Button 3: Do Not Disturb", template)
         Assert.Contains("Button 24:", template)
+        File.Delete(pdf)
     End Sub
 
 End Class

@@ -76,6 +76,9 @@ Public Class OnlineTests
         Assert.Contains("key|201|12|10||", lines)
         Assert.Contains("key|201|3|00||", lines)
         Assert.Empty(boxes.Texts)
+        Assert.Contains("201 Saved", DisplayText())
+        Assert.Equal("CFA", KeyLabel(main, 12).Text)
+        Assert.Equal("", KeyLabel(main, 3).Text)
     End Sub
 
     <Fact>
@@ -84,6 +87,7 @@ Public Class OnlineTests
         Assert.Equal({"Register returned 202: Login failure."}, boxes.Texts)
         Assert.Contains(" (Offline)", DisplayText())
         main.Dispose()
+        CloseLog()
 
         Dim data As String = StartOnline(boxes, "1234", main)
         IO.File.WriteAllText(data, IO.File.ReadAllText(data).Replace("ext|201|1234|Front|", "ext|201|1234|Lobby|"))

@@ -130,11 +130,12 @@ Module Utils
             GetPreferences()
 
             ' The buffer is pre-filled with 255 spaces because FindExecutable writes its result
-            ' into this string; the text is then cut at the first null character.
+            ' into this string; the text is then cut at the first null character, and a buffer
+            ' left as it was gives no help engine.
             HelpEngine = New String(" "c, 255)
             ' Find out what app is associated with .CHM files
             FindExecutable(Strings.GetString("APPLICATION_NAME") & ".chm", My.Computer.FileSystem.CurrentDirectory & "\", HelpEngine)
-            HelpEngine = Left(HelpEngine, InStr(HelpEngine, CType(vbNullChar, String)) - 1)
+            HelpEngine = Left(HelpEngine, InStr(HelpEngine & vbNullChar, CType(vbNullChar, String)) - 1).Trim()
             If HelpEngine.Length = 0 Then Log("Help engine not found")
 
         Catch ex As Exception

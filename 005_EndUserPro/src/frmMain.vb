@@ -83,7 +83,7 @@ Public Class frmMain
 
 
             ' get Culture
-            rkApp = Registry.LocalMachine.CreateSubKey(Constants.Constants.END_USER_PRO_SETTINGS_SUBKEY)
+            rkApp = Registry.LocalMachine.OpenSubKey(Constants.Constants.END_USER_PRO_SETTINGS_SUBKEY)
             If Not rkApp Is Nothing Then
                 Utils.culture = CType(rkApp.GetValue("CULTURE", String.Empty), String)
                 rkApp.Close()
@@ -109,7 +109,7 @@ Public Class frmMain
             Dim procs As Process() = Process.GetProcessesByName(Process_Name)
             If procs.Length > 1 Then
                 ' Display message.
-                MessageBox.Show(String.Format(Strings.GetString("PREVIOUS_INSTANCE"), Strings.GetString("APPLICATION_NAME"), Strings.GetString("APPLICATION_NAME"), MessageBoxButtons.OK, MessageBoxIcon.Error))
+                MessageBox.Show(String.Format(Strings.GetString("PREVIOUS_INSTANCE"), Strings.GetString("APPLICATION_NAME")), Strings.GetString("APPLICATION_NAME"), MessageBoxButtons.OK, MessageBoxIcon.Error)
                 ' Close the process.
                 End
             End If
@@ -144,6 +144,7 @@ Public Class frmMain
             ' Get DPI
             Dim formGraphics As Graphics = Me.CreateGraphics
             Me.dpi = CInt(formGraphics.DpiX)
+            formGraphics.Dispose()
 
             ' If any connection data is missing, process setup
             If IPAddress = String.Empty Or Port = String.Empty Or userID = String.Empty Or Password = String.Empty Or ThisPhone.Extension = String.Empty Then
@@ -344,12 +345,12 @@ Public Class frmMain
             Dim dres As DialogResult = ofd.ShowDialog(Me)
             If dres = Windows.Forms.DialogResult.OK Then
                 If Not Utils.currentFile = ofd.FileName Then
-                    Utils.currentFile = ofd.FileName
                     Dim formatter As BinaryFormatter = New BinaryFormatter()
-                    Dim stream As FileStream = New FileStream(ofd.FileName, FileMode.Open)
-                    Utils.ThisPhone = Nothing
-                    Utils.ThisPhone = CType(formatter.Deserialize(stream), Phone)
-                    stream.Close()
+                    formatter.Binder = New TemplateBinder()
+                    Using stream As FileStream = New FileStream(ofd.FileName, FileMode.Open)
+                        Utils.ThisPhone = CType(formatter.Deserialize(stream), Phone)
+                    End Using
+                    Utils.currentFile = ofd.FileName
 
                     If Not Utils.RunningOffline Then
                         Me.tmrOM.Stop()
@@ -384,9 +385,9 @@ Public Class frmMain
             Dim dres As DialogResult = sfd.ShowDialog(Me)
             If dres = Windows.Forms.DialogResult.OK Then
                 Dim formatter As BinaryFormatter = New BinaryFormatter()
-                Dim stream As FileStream = New FileStream(sfd.FileName, FileMode.Create)
-                formatter.Serialize(stream, Utils.ThisPhone)
-                stream.Close()
+                Using stream As FileStream = New FileStream(sfd.FileName, FileMode.Create)
+                    formatter.Serialize(stream, Utils.ThisPhone)
+                End Using
                 Utils.currentFile = sfd.FileName
             End If
 
@@ -808,6 +809,7 @@ Public Class frmMain
                         loopCount = 0
                         MsgTxt = String.Format(Strings.GetString("OM_TIMEOUT"), Me.currentOM_State.ToString)
                         Me.currentOM_State = OM_STATES.IDLE
+                        Me.Cursor = Me.myCursor
                         MsgBox(MsgTxt)
                         Utils.Log(MsgTxt)
                         Me.AbortDownload()
@@ -1024,8 +1026,8 @@ Public Class frmMain
 
                 End If
 
-                ' clear offline state
-                Utils.RunningOffline = False
+                ' clear offline state once the keys have arrived
+                If rc = 1 Then Utils.RunningOffline = False
                 If Not Me.phoneControl Is Nothing Then
                     Me.UpdatePhoneControl()
                 End If
@@ -1263,6 +1265,7 @@ Public Class frmMain
             Me.phoneControl.Dock = DockStyle.Fill
             CType(Me.phoneControl, PhoneProgram.IPhoneControl).SetTime()
 
+            If Me.Panel1.Controls.Count > 0 Then Me.Panel1.Controls(0).Dispose()
             Me.Panel1.Controls.Clear()
             Me.Panel1.Size = New Size(Me.phoneControl.ClientSize.Width, Me.phoneControl.ClientSize.Height)
             Me.Panel1.Controls.Add(Me.phoneControl)
@@ -1343,6 +1346,7 @@ Public Class frmMain
                 Next
 
             End If
+            font.Dispose()
 
         Catch ex As Exception
             Utils.Log("printableTemplate_PrintPage: " & ex.Message)
@@ -1407,5 +1411,19 @@ Public Class frmMain
     End Sub
 
 
+    ''' <summary>
+    ''' A button template holds a Phone with its keys, so a restore reads back only those types; any
+    ''' other type in the file stops it.
+    ''' </summary>
+    Private Class TemplateBinder
+        Inherits SerializationBinder
+
+        Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
+            For Each allowed As Type In New Type() {GetType(Phone), GetType(FunctionButton), GetType(Utils.LanguageEnum)}
+                If allowed.FullName = typeName AndAlso allowed.Assembly.GetName().Name = New System.Reflection.AssemblyName(assemblyName).Name Then Return allowed
+            Next
+            Throw New SerializationException(typeName)
+        End Function
+    End Class
 
 End Class

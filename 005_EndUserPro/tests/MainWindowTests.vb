@@ -156,8 +156,14 @@ Public Class MainWindowTests
         Assert.True(File.Exists(saved))
 
         main.mnuDebug_Default.PerformClick()
+        ' A file that holds no template leaves the phone shown, the file free and a retry open.
+        Dim shown As Phone = Utils.ThisPhone
         Dim copy As String = saved & ".dat"
-        File.Copy(saved, copy)
+        File.WriteAllText(copy, "not a template")
+        ChooseFile(copy)
+        main.mnuFile_Restore.PerformClick()
+        Assert.Same(shown, Utils.ThisPhone)
+        File.Copy(saved, copy, True)
         ChooseFile(copy)
         main.mnuFile_Restore.PerformClick()
 

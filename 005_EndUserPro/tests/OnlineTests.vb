@@ -94,6 +94,11 @@ Public Class OnlineTests
         main.mnuDebug_Refresh.PerformClick()
         WaitIdle(main)
         Assert.Contains("201 Lobby", DisplayText())
+
+        ' The system refuses the keys: the phone goes offline.
+        main.OnProgramKeyResult(200, "201", New OandM.ButtonDef() {})
+        Assert.Equal("GetProgrammableKeys returned 200: Data not found.", boxes.Texts.Last())
+        Assert.Contains(" (Offline)", DisplayText())
     End Sub
 
 End Class

@@ -88,7 +88,8 @@ Public Class Logger
             DebugWriter.AutoFlush = True
             logFile = sPath + sFile
         Catch x As Exception
-            Log("Logger.Init: " + x.Message)
+            ' Not through Log: at a day change Write would call Init again.
+            Trace.WriteLine("Logger.Init: " + x.Message)
         End Try
     End Sub
 
@@ -110,7 +111,8 @@ Public Class Logger
                 End If
             End If
         Catch x As Exception
-            Log("Logger.Write: " + x.Message)
+            ' Not through Log: Write would fail the same way again.
+            Trace.WriteLine("Logger.Write: " + x.Message)
         End Try
     End Sub
 

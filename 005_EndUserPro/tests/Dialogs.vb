@@ -54,7 +54,7 @@ Friend Module Dialogs
 
     ''' <summary>
     ''' Closes the day's log file that Utils.Initialize opened, as the next start opens it again, and
-    ''' drops the logger: a closed one would go on writing to its closed file without end.
+    ''' drops the logger.
     ''' </summary>
     Friend Sub CloseLog()
         Dim field As FieldInfo = GetType(Utils).GetField("myLogger", BindingFlags.NonPublic Or BindingFlags.Static)

@@ -36,12 +36,22 @@ namespace Localization
                 // External resolution is switched off so the settings file cannot pull in other
                 // documents while it is parsed.
                 reader.XmlResolver = null;
-                if (s.CanDeserialize(reader))
+                try
                 {
-                    csettings = s.Deserialize(reader) as CultureSettings;
+                    if (s.CanDeserialize(reader))
+                    {
+                        csettings = s.Deserialize(reader) as CultureSettings;
+                    }
                 }
-                reader.Close();
-                r.Close();
+                catch (InvalidOperationException)
+                {
+                    // Content that does not read as settings gives the defaults too.
+                }
+                finally
+                {
+                    reader.Close();
+                    r.Close();
+                }
             }
             return csettings;
         }

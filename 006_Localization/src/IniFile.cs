@@ -93,9 +93,9 @@ namespace Localization
             string str = this.InternalGetString(section, key, string.Empty);
             if (!string.IsNullOrEmpty(str))
             {
-                // TryParse writes 0 into result when parsing fails, so text that is not a number
-                // gives 0, not defValue.
-                int.TryParse(str, out result);
+                // TryParse writes 0 into result when parsing fails, so defValue is put back for
+                // text that is not a number.
+                if (!int.TryParse(str, out result)) result = defValue;
             }
 
             return result;
@@ -114,9 +114,9 @@ namespace Localization
             string str = this.InternalGetString(section, key, string.Empty);
             if (!string.IsNullOrEmpty(str))
             {
-                // As with ReadInteger, text that is not "True" or "False" in any letter case makes
-                // result false instead of defValue.
-                bool.TryParse(str, out result);
+                // As with ReadInteger, text that is not "True" or "False" in any letter case gives
+                // defValue.
+                if (!bool.TryParse(str, out result)) result = defValue;
             }
 
             return result;

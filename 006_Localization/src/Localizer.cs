@@ -66,7 +66,7 @@ namespace Localization
             {
                 if (xmlMissing == null)
                 {
-                    xmlMissing = new ContactXmlWriter(basePath + "\\Missing.xml");
+                    xmlMissing = new ContactXmlWriter(String.IsNullOrEmpty(basePath) ? "Missing.xml" : basePath + "\\Missing.xml");
                 }
                 return xmlMissing;
             }
@@ -102,6 +102,7 @@ namespace Localization
         public Localizer()
         {
             m_culture = CultureInfo.InvariantCulture;
+            m_curList = new ArrayList();
         }
 
         private Localizer(CultureInfo culture)
@@ -687,19 +688,20 @@ Console.WriteLine("Master.BaseName = " + Localizer.rm.BaseName);
                         SetProperty(infoList[iInfo], "Font", crm);
                     }
                     // Do other collections here.
-                    if (infoList[iInfo].Type.IsSubclassOf(typeof(ToolStripComboBox)))
+                    // Every value is null here, so the kind of control is told by its type.
+                    if (typeof(ToolStripComboBox).IsAssignableFrom(infoList[iInfo].Type))
                     {
                         ExtractItems(crm, infoList[iInfo].Name);
                     }
-                    else if (infoList[iInfo].Value is ComboBox)
+                    else if (typeof(ComboBox).IsAssignableFrom(infoList[iInfo].Type))
                     {
                         ExtractItems(crm, infoList[iInfo].Name);
                     }
-                    else if (infoList[iInfo].Value is ListBox)
+                    else if (typeof(ListBox).IsAssignableFrom(infoList[iInfo].Type))
                     {
                         ExtractItems(crm, infoList[iInfo].Name);
                     }
-                    else if (infoList[iInfo].Value is DomainUpDown)
+                    else if (typeof(DomainUpDown).IsAssignableFrom(infoList[iInfo].Type))
                     {
                         ExtractItems(crm, infoList[iInfo].Name);
                     }
@@ -708,7 +710,7 @@ Console.WriteLine("Master.BaseName = " + Localizer.rm.BaseName);
                         TreeView treeView = (TreeView)infoList[iInfo].Value;
                         ReloadTreeViewNodes(treeView, crm);
                     }
-                    if (infoList[iInfo].Value is UserControl)
+                    if (typeof(UserControl).IsAssignableFrom(infoList[iInfo].Type) && !infoList[iInfo].Name.Equals("$this"))
                     {
                         ExtractResources(infoList[iInfo].Type);
                     }
@@ -800,7 +802,7 @@ Console.WriteLine("Master.BaseName = " + Localizer.rm.BaseName);
                 {
                     File.Delete(fileName);
                 }
-                File.AppendAllText(fileName, "using System;\r\n\r\n");
+                File.AppendAllText(fileName, "using System;\r\nusing System.Collections.Specialized;\r\n\r\n");
                 File.AppendAllText(fileName, "namespace " + t.Namespace);
                 File.AppendAllText(fileName, "{\r\n");
                 File.AppendAllText(fileName, "    public class " + t.Name);
@@ -836,7 +838,7 @@ Console.WriteLine("Master.BaseName = " + Localizer.rm.BaseName);
                 File.AppendAllText(fileName, "\r\n        public static void InitTable()\r\n{\r\n");
                 for (int iKey = 0; iKey < strings.AllKeys.Length; iKey++)
                 {
-                    File.AppendAllText(fileName, string.Format("            defaultStrings.Add({0}, \"{1}\");\r\n", strings.Keys[iKey], strings[iKey]));
+                    File.AppendAllText(fileName, string.Format("            defaultStrings.Add({0}, \"{1}\");\r\n", strings.Keys[iKey], strings[iKey].Replace("\\", "\\\\").Replace("\"", "\\\"")));
                 }
                 File.AppendAllText(fileName, "        }\r\n");
 
@@ -980,7 +982,8 @@ Console.WriteLine("Master.BaseName = " + Localizer.rm.BaseName);
                 {
                     for (int iNode = 1; iNode < treeView.Nodes.Count; iNode++)
                     {
-                        nodes[iNode] = (TreeNode)resources.GetObject(key + iNode.ToString(), m_culture);
+                        // A node without its own key is kept as it is.
+                        nodes[iNode] = (TreeNode)resources.GetObject(key + iNode.ToString(), m_culture) ?? treeView.Nodes[iNode];
                     }
                     // creating a new instance of TreeNodeCollection
                     // is impossible, so clear and add
@@ -1190,7 +1193,7 @@ Console.WriteLine("Master.BaseName = " + Localizer.rm.BaseName);
                 // resources throw, which sends the key to the missing list below.
                 if (resources != null)
                     resources.GetString(name, CultureInfo.InvariantCulture);
-                res = rm.GetString(name, m_culture);
+                res = rm.GetString(resources.BaseName + "." + name, m_culture);
             }
             catch (Exception)
             {

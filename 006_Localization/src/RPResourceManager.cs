@@ -65,13 +65,14 @@ namespace Localization
             {
                 // deserialize this file, and then create a ResourceSet
                 XmlSerializer s = new XmlSerializer(typeof(ContactXML));
-                TextReader reader = File.OpenText(fileName);
-                ContactXML data = (ContactXML) s.Deserialize(reader); 
-                ResourceSet set = new ResourceSet(new ContactXmlReader(data));
-                // Add throws if the culture is already present. That throw is swallowed here,
-                // along with any other load error, so the culture simply ends up with no set.
-                this.ResourceSets.Add(culture, set);
-                reader.Close();
+                using (TextReader reader = File.OpenText(fileName))
+                {
+                    ContactXML data = (ContactXML) s.Deserialize(reader); 
+                    ResourceSet set = new ResourceSet(new ContactXmlReader(data));
+                    // Add throws if the culture is already present. That throw is swallowed here,
+                    // along with any other load error, so the culture simply ends up with no set.
+                    this.ResourceSets.Add(culture, set);
+                }
             }
             catch
             {
@@ -141,9 +142,9 @@ namespace Localization
                 }
 
                 // Parents are loaded recursively until the invariant culture is reached. The
-                // HasResourceSet check at the top stops the recursion, because InvariantCulture is
-                // its own parent.
-                if (culture.Parent != null) 
+                // invariant culture is its own parent, so the recursion stops there, whether its
+                // file loaded or not.
+                if (culture.Parent != null && !culture.Equals(CultureInfo.InvariantCulture)) 
                 {
                     CultureInfo parent = culture.Parent;
 

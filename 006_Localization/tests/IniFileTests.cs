@@ -20,10 +20,10 @@ namespace Localization.Tests
             Assert.Equal("fallback", ini.ReadString("Main", "Missing", "fallback"));
             Assert.Equal(42, ini.ReadInteger("Main", "Count", 7));
             Assert.Equal(7, ini.ReadInteger("Main", "Missing", 7));
-            Assert.Equal(0, ini.ReadInteger("Main", "Word", 7));
+            Assert.Equal(7, ini.ReadInteger("Main", "Word", 7));
             Assert.True(ini.ReadBoolean("Main", "Shown", false));
             Assert.True(ini.ReadBoolean("Other", "Shown", true));
-            Assert.False(ini.ReadBoolean("Main", "Word", true));
+            Assert.True(ini.ReadBoolean("Main", "Word", true));
 
             ini.BufferLength = 4;
             Assert.Equal("Ren", ini.ReadString("Main", "Title"));

@@ -2,6 +2,7 @@ using System;
 using System.Globalization;
 using System.IO;
 using System.Linq;
+using System.Reflection;
 using System.Xml.Serialization;
 using Xunit;
 
@@ -49,6 +50,11 @@ namespace Localization.Tests
             Assert.Equal("Bye", Localizer.GetString("FAREWELL", new CultureInfo("fr")));
             Assert.Null(Localizer.GetString("MISSING"));
             Assert.True(File.Exists(Path.Combine(dir, "fr", "Strings.xml")));
+
+            // A root file that does not read leaves the strings unfound.
+            Write(Path.Combine("broken", "Strings.xml"), "<ContactXML>");
+            Localizer.Initialize("Strings", Path.Combine(dir, "broken"));
+            Assert.Null(Localizer.GetString("GREETING"));
         }
 
         [Fact]
@@ -58,7 +64,8 @@ namespace Localization.Tests
             Write(Path.Combine("de", "Strings.txt"),
                 "SampleForm.Text=Beispiel",
                 "SampleForm.okButton.Text=Gut",
-                "SampleForm.nameBox.Text=never");
+                "SampleForm.nameBox.Text=never",
+                "SampleForm.sizeBox.Items=Klein");
             Localizer.Initialize("Strings", dir);
             SampleForm form = new SampleForm();
 
@@ -66,6 +73,10 @@ namespace Localization.Tests
 
             Assert.Equal("Beispiel", form.Text);
             Assert.Equal(new[] { "Gut", "Name", "typed" }, form.Controls.Cast<System.Windows.Forms.Control>().Select(c => c.Text));
+            Assert.Equal("Klein", form.sizeBox.Items[0]);
+            SampleForm plain = new SampleForm();
+            new Localizer().ChangeFormLanguage(plain);
+            Assert.Equal("Example", plain.Text);
             string missing = Path.Combine(dir, "Missing.xml");
             Localizer.SaveMissing(missing);
             ExtensionItem item = Read(missing).ContactItems[0].Extensions.Single(e => e.name == "SampleForm.nameLabel.Text");
@@ -90,8 +101,31 @@ namespace Localization.Tests
             Localizer.SaveMissing(missing);
             var names = Read(missing).ContactItems[0].Extensions.Select(e => e.name).ToList();
             Assert.Contains("SampleForm.okButton.Text", names);
+            Assert.Contains("SampleForm.sizeBox.Items", names);
             Assert.Contains("WELCOME", names);
             Assert.Contains("public const string WELCOME = \"WELCOME\";", File.ReadAllText("Localization.Tests.SampleStrings.cs"));
+            var compiled = new Microsoft.CSharp.CSharpCodeProvider().CompileAssemblyFromFile(
+                new System.CodeDom.Compiler.CompilerParameters(new[] { "System.dll", typeof(Localizer).Assembly.Location }) { GenerateInMemory = true },
+                "Localization.Tests.SampleStrings.cs");
+            Assert.Empty(compiled.Errors);
+
+            // With no folder given, the list goes to the working directory.
+            string working = Directory.GetCurrentDirectory();
+            Directory.SetCurrentDirectory(Directory.CreateDirectory(Path.Combine(dir, "working")).FullName);
+            FieldInfo writer = typeof(Localizer).GetField("xmlMissing", BindingFlags.NonPublic | BindingFlags.Static);
+            object recorded = writer.GetValue(null);
+            writer.SetValue(null, null);
+            try
+            {
+                Localizer.Initialize("Strings", null);
+                Localizer.SaveMissing();
+            }
+            finally
+            {
+                writer.SetValue(null, recorded);
+                Directory.SetCurrentDirectory(working);
+            }
+            Assert.True(File.Exists(Path.Combine(dir, "working", "Missing.xml")));
         }
 
         [Fact]

@@ -10,6 +10,7 @@ namespace Localization.Tests
         private Button okButton = new Button { Name = "okButton", Text = "OK" };
         private Label nameLabel = new Label { Name = "nameLabel", Text = "Name" };
         private TextBox nameBox = new TextBox { Name = "nameBox", Text = "typed" };
+        internal ComboBox sizeBox = new ComboBox { Name = "sizeBox", Items = { "Small" } };
 
         public SampleForm()
         {

@@ -538,21 +538,26 @@ namespace OandM
         public int SetExtensionName(String extNo, String name)
         {
             int rc = 900;
+            IntPtr Name = IntPtr.Zero;
+            IntPtr Wide = IntPtr.Zero;
             try
             {
                 if (name.Length > 6)
                 {
                     name = name.Substring(0, 6);
                 }
-                IntPtr Name = Marshal.StringToHGlobalAnsi(name);
-                IntPtr Wide = Marshal.StringToHGlobalUni(String.Empty);
+                Name = Marshal.StringToHGlobalAnsi(name);
+                Wide = Marshal.StringToHGlobalUni(String.Empty);
                 rc = OM_SetExtensionName(mySetCallback, extNo, name, String.Empty);
-                Marshal.FreeHGlobal(Name);
-                Marshal.FreeHGlobal(Wide);
             }
             catch (Exception ex)
             {
                 Log("SetExtensionName Error: " + ex.Message);
+            }
+            finally
+            {
+                Marshal.FreeHGlobal(Name);
+                Marshal.FreeHGlobal(Wide);
             }
             return rc;
 
@@ -585,36 +590,43 @@ namespace OandM
             item.ExpansionData = new Byte[OM_STR_FUNCEXDATA];
             item.FunctionName = new Byte[OM_STR_FUNCNAME];
             item.FunctionNo = new Byte[OM_STR_FUNCNO];
-            for (int loop = 0; loop < keys.Length; loop++)
+            int rc;
+            try
             {
-                item.ButtonNo = keys[loop].ButtonNo;
-                Array.Clear(item.FunctionName, 0, item.FunctionName.Length);
-                Array.Clear(item.ExpansionData, 0, item.ExpansionData.Length);
-                Array.Clear(item.FunctionNo, 0, item.FunctionNo.Length);
-                if (!String.IsNullOrEmpty(keys[loop].FunctionName))
+                for (int loop = 0; loop < keys.Length; loop++)
                 {
-                    // The UTF-8 bytes must fit the field width (128, 25 and 4 bytes). A longer
-                    // value makes CopyTo throw ArgumentException, and that exception is not caught
-                    // here. Null or empty strings leave the field all zero.
-                    ptrData = Encoding.UTF8.GetBytes(keys[loop].FunctionName);
-                    ptrData.CopyTo(item.FunctionName, 0);
+                    item.ButtonNo = keys[loop].ButtonNo;
+                    Array.Clear(item.FunctionName, 0, item.FunctionName.Length);
+                    Array.Clear(item.ExpansionData, 0, item.ExpansionData.Length);
+                    Array.Clear(item.FunctionNo, 0, item.FunctionNo.Length);
+                    if (!String.IsNullOrEmpty(keys[loop].FunctionName))
+                    {
+                        // The UTF-8 bytes must fit the field width (128, 25 and 4 bytes). A longer
+                        // value makes CopyTo throw ArgumentException, and that exception is not caught
+                        // here. Null or empty strings leave the field all zero.
+                        ptrData = Encoding.UTF8.GetBytes(keys[loop].FunctionName);
+                        ptrData.CopyTo(item.FunctionName, 0);
+                    }
+                    if (!String.IsNullOrEmpty(keys[loop].ExpansionData))
+                    {
+                        expData = Encoding.UTF8.GetBytes(keys[loop].ExpansionData);
+                        expData.CopyTo(item.ExpansionData, 0);
+                    }
+                    if (!String.IsNullOrEmpty(keys[loop].FunctionNo))
+                    {
+                        numData = Encoding.UTF8.GetBytes(keys[loop].FunctionNo);
+                        numData.CopyTo(item.FunctionNo, 0);
+                    }
+                    Marshal.StructureToPtr(item, data, true);
+                    // Steps the write pointer by one packed item.
+                    data = new IntPtr(data.ToInt64() + size);
                 }
-                if (!String.IsNullOrEmpty(keys[loop].ExpansionData))
-                {
-                    expData = Encoding.UTF8.GetBytes(keys[loop].ExpansionData);
-                    expData.CopyTo(item.ExpansionData, 0);
-                }
-                if (!String.IsNullOrEmpty(keys[loop].FunctionNo))
-                {
-                    numData = Encoding.UTF8.GetBytes(keys[loop].FunctionNo);
-                    numData.CopyTo(item.FunctionNo, 0);
-                }
-                Marshal.StructureToPtr(item, data, true);
-                // Steps the write pointer by one packed item.
-                data = new IntPtr(data.ToInt64() + size);
+                rc = OM_SetProgrammableFunctionKey(mySetCallback, extNo, ptr, count);
             }
-            int rc = OM_SetProgrammableFunctionKey(mySetCallback, extNo, ptr, count);
-            Marshal.FreeHGlobal(ptr);
+            finally
+            {
+                Marshal.FreeHGlobal(ptr);
+            }
             return rc;
         }
         public int GetTextMessages()
@@ -630,11 +642,11 @@ namespace OandM
         {
             int rc = 0;
             Byte[] ptrData;
+            IntPtr ptr = IntPtr.Zero;
             try
             {
                 TxtMsgItem item = new TxtMsgItem();
                 IntPtr data;
-                IntPtr ptr;
                 int size = Marshal.SizeOf(item);
                 // The block holds 101 bytes per message, written back to back.
                 ptr = Marshal.AllocHGlobal(size * msgs.Length);
@@ -651,11 +663,14 @@ namespace OandM
                     data = new IntPtr(data.ToInt64() + size);
                 }
                 rc = OM_SetTextMessagesSetup(mySetCallback, ptr, count);
-                Marshal.FreeHGlobal(ptr);
             }
             catch (Exception ex)
             {
                 Log("SetTextMessages Error: " + ex.Message);
+            }
+            finally
+            {
+                Marshal.FreeHGlobal(ptr);
             }
             return rc;
         }
@@ -684,33 +699,40 @@ namespace OandM
             item.ExpansionData = new Byte[OM_STR_FUNCEXDATA];
             item.FunctionName = new Byte[OM_STR_FUNCNAME];
             item.FunctionNo = new Byte[OM_STR_FUNCNO];
-            for (int loop = 0; loop < keys.Length; loop++)
+            int rc;
+            try
             {
-                item.KeyNo = keys[loop].ButtonNo;
-                Array.Clear(item.FunctionName, 0, item.FunctionName.Length);
-                Array.Clear(item.ExpansionData, 0, item.ExpansionData.Length);
-                Array.Clear(item.FunctionNo, 0, item.FunctionNo.Length);
-                if (!String.IsNullOrEmpty(keys[loop].FunctionName))
+                for (int loop = 0; loop < keys.Length; loop++)
                 {
-                    nameData = Encoding.UTF8.GetBytes(keys[loop].FunctionName);
-                    nameData.CopyTo(item.FunctionName, 0);
+                    item.KeyNo = keys[loop].ButtonNo;
+                    Array.Clear(item.FunctionName, 0, item.FunctionName.Length);
+                    Array.Clear(item.ExpansionData, 0, item.ExpansionData.Length);
+                    Array.Clear(item.FunctionNo, 0, item.FunctionNo.Length);
+                    if (!String.IsNullOrEmpty(keys[loop].FunctionName))
+                    {
+                        nameData = Encoding.UTF8.GetBytes(keys[loop].FunctionName);
+                        nameData.CopyTo(item.FunctionName, 0);
+                    }
+                    if (!String.IsNullOrEmpty(keys[loop].ExpansionData))
+                    {
+                        expData = Encoding.UTF8.GetBytes(keys[loop].ExpansionData);
+                        expData.CopyTo(item.ExpansionData, 0);
+                    }
+                    if (!String.IsNullOrEmpty(keys[loop].FunctionNo))
+                    {
+                        numData = Encoding.UTF8.GetBytes(keys[loop].FunctionNo);
+                        numData.CopyTo(item.FunctionNo, 0);
+                    }
+                    Marshal.StructureToPtr(item, data, true);
+                    data = new IntPtr(data.ToInt64() + size);
                 }
-                if (!String.IsNullOrEmpty(keys[loop].ExpansionData))
-                {
-                    expData = Encoding.UTF8.GetBytes(keys[loop].ExpansionData);
-                    expData.CopyTo(item.ExpansionData, 0);
-                }
-                if (!String.IsNullOrEmpty(keys[loop].FunctionNo))
-                {
-                    numData = Encoding.UTF8.GetBytes(keys[loop].FunctionNo);
-                    numData.CopyTo(item.FunctionNo, 0);
-                }
-                Marshal.StructureToPtr(item, data, true);
-                data = new IntPtr(data.ToInt64() + size);
+                uint dss = Convert.ToUInt32(dssNo);
+                rc = OM_SetDSSKeyAssignment(mySetCallback, dss, ptr, count);
             }
-            uint dss = Convert.ToUInt32(dssNo);
-            int rc = OM_SetDSSKeyAssignment(mySetCallback, dss, ptr, count);
-            Marshal.FreeHGlobal(ptr);
+            finally
+            {
+                Marshal.FreeHGlobal(ptr);
+            }
             return rc;
         }
         public int GetAllAcdGroupAssignments()
@@ -830,17 +852,24 @@ namespace OandM
             uint count = Convert.ToUInt32(modes.Length);
             item.TransNo = new Byte[OM_STR_EXTNO];
             Byte[] numData;
-            for (int loop = 0; loop < modes.Length; loop++)
+            int rc;
+            try
             {
-                item.TransContents = modes[loop].Condition;
-                Array.Clear(item.TransNo, 0, OM_STR_EXTNO);
-                numData = Encoding.UTF8.GetBytes(modes[loop].Number);
-                numData.CopyTo(item.TransNo, 0);
-                Marshal.StructureToPtr(item, data, true);
-                data = new IntPtr(data.ToInt64() + size);
+                for (int loop = 0; loop < modes.Length; loop++)
+                {
+                    item.TransContents = modes[loop].Condition;
+                    Array.Clear(item.TransNo, 0, OM_STR_EXTNO);
+                    numData = Encoding.UTF8.GetBytes(modes[loop].Number);
+                    numData.CopyTo(item.TransNo, 0);
+                    Marshal.StructureToPtr(item, data, true);
+                    data = new IntPtr(data.ToInt64() + size);
+                }
+                rc = OM_SetCallForward(mySetCallback, ext, ptr, count);
             }
-            int rc = OM_SetCallForward(mySetCallback, ext, ptr, count);
-            Marshal.FreeHGlobal(ptr);
+            finally
+            {
+                Marshal.FreeHGlobal(ptr);
+            }
             return rc;
         }
         public int GetFollowMe(String ext)
@@ -849,32 +878,39 @@ namespace OandM
         }
         /// <summary>
         /// The enable flag is sent as 1 for on and 0 for off. Each number is written into a slot
-        /// OM_MAX_EXTNO (512) bytes apart.
+        /// of OM_STR_EXTNO (9) bytes, back to back.
         /// </summary>
         public int SetFollowMe(String ext,bool enable, String[] numbers)
         {
             IntPtr data;
             IntPtr ptr;
 
-            int size = OM_MAX_EXTNO;
+            int size = OM_STR_EXTNO;
             ptr = Marshal.AllocHGlobal(size * numbers.Length);
             ExtString item = new ExtString();
-            item.Data=new Byte[OM_MAX_EXTNO];
+            item.Data=new Byte[OM_STR_EXTNO];
             data = ptr;
             uint onOff = 0;
             if (enable) onOff = 1;
             uint count = Convert.ToUInt32(numbers.Length);
             Byte[] numData;
-            for (int loop = 0; loop < numbers.Length; loop++)
+            int rc;
+            try
             {
-                Array.Clear(item.Data, 0, item.Data.Length);
-                numData = Encoding.UTF8.GetBytes(numbers[loop]);
-                numData.CopyTo(item.Data, 0);
-                Marshal.StructureToPtr(item, data, true);
-                data = new IntPtr(data.ToInt64() + size);
+                for (int loop = 0; loop < numbers.Length; loop++)
+                {
+                    Array.Clear(item.Data, 0, item.Data.Length);
+                    numData = Encoding.UTF8.GetBytes(numbers[loop]);
+                    numData.CopyTo(item.Data, 0);
+                    Marshal.StructureToPtr(item, data, true);
+                    data = new IntPtr(data.ToInt64() + size);
+                }
+                rc = OM_SetFollowMe(mySetCallback, ext, onOff,ptr, count);
             }
-            int rc = OM_SetFollowMe(mySetCallback, ext, onOff,ptr, count);
-            Marshal.FreeHGlobal(ptr);
+            finally
+            {
+                Marshal.FreeHGlobal(ptr);
+            }
             return rc;
         }
         public int GetDoNotDisturb(String ext)
@@ -1175,8 +1211,8 @@ namespace OandM
                     Byte[] baName;
                     Byte[] baData;
                     Byte[] baNo;
+                    // The stride is the packed size of 161 bytes that SetProgrammableKeys writes.
                     int size = Marshal.SizeOf(item);
-                    while ((size % 4) != 0) size++;
                     for (int loop = 0; loop< count; loop++)
                     {
                         item = (FunctionItem)Marshal.PtrToStructure(data, typeof(FunctionItem));
@@ -1221,8 +1257,8 @@ namespace OandM
                     IntPtr data = items;
                     uint txtNo;
                     Byte[] baText;
+                    // The stride is the packed size of 101 bytes that SetTextMessages writes.
                     int size = Marshal.SizeOf(item);
-                    while ((size % 4) != 0) size++;
                     for (int loop = 0; loop < count; loop++)
                     {
                         item = (TxtMsgItem)Marshal.PtrToStructure(data, typeof(TxtMsgItem));
@@ -1522,8 +1558,8 @@ namespace OandM
 
         }
         /// <summary>
-        /// Each entry is read with PtrToStringAuto and the pointer moves 4 bytes per entry. Every
-        /// string read, including an empty one, is added to the result.
+        /// Each entry is read as ANSI text from a slot of OM_STR_EXTNO (9) bytes, as in the extension
+        /// list. Every string read, including an empty one, is added to the result.
         /// </summary>
         private void FollowMeProc(int rc, String extNo, IntPtr numbers, uint count)
         {
@@ -1534,11 +1570,11 @@ namespace OandM
                 if (rc == OM_OK)
                 {
                     String num;
-                    int size = 4;
+                    int size = OM_STR_EXTNO;
                     IntPtr data = numbers;
                     for (int loop = 0; loop < count; loop++)
                     {
-                        num = Marshal.PtrToStringAuto(data);
+                        num = Marshal.PtrToStringAnsi(data);
                         fms.Add(num);
                         data = new IntPtr(data.ToInt64() + size);
                     }

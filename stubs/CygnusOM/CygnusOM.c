@@ -259,14 +259,14 @@ static void fill_pair(unsigned char *p, const rec *r) { put32(p, num(r, 2)); put
 static void fill_night(unsigned char *p, const rec *r) { put32(p, num(r, 1)); put32(p + 4, num(r, 2)); }
 static void fill_ring(unsigned char *p, const rec *r) { for (int k = 0; k < 4; k++) put32(p + 4 * k, num(r, 2 + k)); }
 static void fill_fwd(unsigned char *p, const rec *r) { put(p, str(r, 3), 9); put32(p + 9, num(r, 2)); }
-static void fill_follow(unsigned char *p, const rec *r) { put(p, str(r, 2), 4); }
+static void fill_follow(unsigned char *p, const rec *r) { put(p, str(r, 2), 9); }
 
 static void run_svc(job *j) { run_list(j, "svc", NULL, 18, fill_svc, 0); }
 static void run_trunks(job *j) { run_list(j, "trunk", NULL, 4, fill_trunk, 0); }
 static void run_exts(job *j) { run_list(j, "ext", NULL, 9, fill_slot, 0); }
 static void run_vexts(job *j) { run_list(j, "vext", NULL, 9, fill_slot, 0); }
 static void run_names(job *j) { run_list(j, "ext", NULL, 107, fill_name, 0); }
-static void run_texts(job *j) { run_list(j, "text", NULL, 104, fill_text, 0); }
+static void run_texts(job *j) { run_list(j, "text", NULL, 101, fill_text, 0); }
 static void run_night(job *j) { run_list(j, "night", NULL, 8, fill_night, 0); }
 
 int OM_GetServiceCodeList(void *cb) { return go(run_svc, cb, 0, 0, 0, 0, 0, 0, NULL, 0, 0); }
@@ -294,12 +294,12 @@ static void run_ext_list(job *j, const char *type, size_t stride, fill_fn fill)
     free(buf);
 }
 
-/* ProgKeyProc steps by the packed size rounded up to 4 bytes: 164. */
-static void run_keys(job *j) { run_ext_list(j, "key", 164, fill_key); }
+/* Keys come packed, 161 bytes a key, as SetProgrammableKeys sends them. */
+static void run_keys(job *j) { run_ext_list(j, "key", 161, fill_key); }
 static void run_acd(job *j) { run_ext_list(j, "acd", 8, fill_pair); }
 static void run_fwd(job *j) { run_ext_list(j, "fwd", 13, fill_fwd); }
-/* FollowMeProc reads one string every 4 bytes. */
-static void run_follow(job *j) { run_ext_list(j, "follow", 4, fill_follow); }
+/* Follow-me numbers come in slots of the extension's width, 9 bytes. */
+static void run_follow(job *j) { run_ext_list(j, "follow", 9, fill_follow); }
 
 int OM_GetProgrammableFunctionKey(void *cb, const char *ext) { return go(run_keys, cb, ext, 0, 0, 0, 0, 0, NULL, 0, 0); }
 int OM_GetACDAgentExtForACDGrp(void *cb, const char *ext) { return go(run_acd, cb, ext, 0, 0, 0, 0, 0, NULL, 0, 0); }
@@ -490,8 +490,8 @@ static int store_fwd(const unsigned char *p, const char *ext)
 
 static int store_follow(const unsigned char *p, const char *ext)
 {
-    char nb[520];
-    add(3, "follow", ext, get(p, 511, nb));
+    char nb[16];
+    add(3, "follow", ext, get(p, 9, nb));
     return 1;
 }
 
@@ -531,8 +531,8 @@ static void run_set_acd(job *j) { run_store(j, "acd", 8, store_acd, 1, 64, 0); }
 static void run_set_ring(job *j) { run_store(j, "ring", 16, store_ring, 1, 64, 100); }
 static void run_set_night(job *j) { run_store(j, "night", 8, store_night, 0, 32, 0); }
 static void run_set_fwd(job *j) { run_store(j, "fwd", 13, store_fwd, 1, 5, 0); }
-/* SetFollowMe writes each number in a slot of OM_MAX_EXTNO (512) bytes. */
-static void run_set_follow(job *j) { run_store(j, "follow", 512, store_follow, 1, 511, 0); }
+/* SetFollowMe writes each number in a slot of 9 bytes. */
+static void run_set_follow(job *j) { run_store(j, "follow", 9, store_follow, 1, 511, 0); }
 
 int OM_SetProgrammableFunctionKey(void *cb, const char *ext, const void *items, unsigned n) { return go(run_set_keys, cb, ext, 0, 0, 0, 0, 72, items, n, 161); }
 int OM_SetTextMessagesSetup(void *cb, const void *items, unsigned n) { return go(run_set_texts, cb, 0, 0, 0, 0, 0, 82, items, n, 101); }
@@ -547,5 +547,5 @@ int OM_SetCallForward(void *cb, const char *ext, const void *items, unsigned n) 
 int OM_SetFollowMe(void *cb, const char *ext, unsigned onoff, const void *items, unsigned n)
 {
     char b[16];
-    return go(run_set_follow, cb, ext, itoa_(onoff ? 1 : 0, b), 0, 0, 0, 152, items, n, 512);
+    return go(run_set_follow, cb, ext, itoa_(onoff ? 1 : 0, b), 0, 0, 0, 152, items, n, 9);
 }

@@ -74,7 +74,9 @@ Public Class LayoutUtils
                 ' AutoSize controls size themselves to their content and are left alone.
                 If Not (btn.AutoSize) Then
                     Dim sz As SizeF
-                    sz = btn.CreateGraphics.MeasureString(btn.Text, btn.Font)
+                    Using g As Graphics = btn.CreateGraphics
+                        sz = g.MeasureString(btn.Text, btn.Font)
+                    End Using
                     ' The 25% margin leaves room around the text, so text measuring 80 pixels
                     ' gives 100. CInt rounds half to even, so 100.5 becomes 100. The width only
                     ' ever grows here.
@@ -123,7 +125,9 @@ Public Class LayoutUtils
                 chk = CType(ctrl, CheckBox)
                 If Not (chk.AutoSize) Then
                     Dim sz As SizeF
-                    sz = chk.CreateGraphics.MeasureString(chk.Text, chk.Font)
+                    Using g As Graphics = chk.CreateGraphics
+                        sz = g.MeasureString(chk.Text, chk.Font)
+                    End Using
                     ' Text measuring 80 pixels gives 80 * 1.25 + 40 = 140.
                     textWidth = CInt((sz.Width * 1.25) + lBOX)
                     If chk.Width < textWidth Then
@@ -170,7 +174,9 @@ Public Class LayoutUtils
                     ' The width follows the widest item, not the text currently shown.
                     For Each value In cbo.Items
                         Dim sz As SizeF
-                        sz = cbo.CreateGraphics.MeasureString(value.ToString, cbo.Font)
+                        Using g As Graphics = cbo.CreateGraphics
+                            sz = g.MeasureString(value.ToString, cbo.Font)
+                        End Using
                         textWidth = CInt(sz.Width * 1.25)
                         If textWidth > biggestWidth Then
                             biggestWidth = textWidth
@@ -223,7 +229,9 @@ Public Class LayoutUtils
                 ' again.
                 If txt.Text <> String.Empty Then
                     Dim sz As SizeF
-                    sz = txt.CreateGraphics.MeasureString(txt.Text, txt.Font)
+                    Using g As Graphics = txt.CreateGraphics
+                        sz = g.MeasureString(txt.Text, txt.Font)
+                    End Using
                     textWidth = CInt(sz.Width * 1.25)
                     If txt.Width < textWidth Then
                         txt.Width = textWidth
@@ -265,7 +273,9 @@ Public Class LayoutUtils
                 lbl = CType(ctrl, Label)
                 If Not lbl.AutoSize Then
                     Dim sz As SizeF
-                    sz = lbl.CreateGraphics.MeasureString(lbl.Text, lbl.Font)
+                    Using g As Graphics = lbl.CreateGraphics
+                        sz = g.MeasureString(lbl.Text, lbl.Font)
+                    End Using
                     ' Labels get a 20% margin, not the 25% used elsewhere, so 80 pixels gives 96.
                     textWidth = CInt(sz.Width * 1.2)
                     If lbl.Width < textWidth Then
@@ -308,7 +318,9 @@ Public Class LayoutUtils
                 chk = CType(ctrl, RadioButton)
                 If Not (chk.AutoSize) Then
                     Dim sz As SizeF
-                    sz = chk.CreateGraphics.MeasureString(chk.Text, chk.Font)
+                    Using g As Graphics = chk.CreateGraphics
+                        sz = g.MeasureString(chk.Text, chk.Font)
+                    End Using
                     ' This is the same sum as for check boxes, so 80 pixels of text gives 140.
                     textWidth = CInt((sz.Width * 1.25) + lBOX)
                     If chk.Width < textWidth Then

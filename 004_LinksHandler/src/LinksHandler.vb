@@ -78,6 +78,7 @@ Public Class LinksHandler
                             End If
                             If Not (linkIcon Is Nothing) Then
                                 item.Image = linkIcon.ToBitmap
+                                linkIcon.Dispose()
                             End If
                             If LinkCollection Is Nothing Then
                                 LinkCollection = New Collection
@@ -94,6 +95,7 @@ Public Class LinksHandler
                             End Try
 
                         End If
+                        CurrentKey.Close()
                     End If
                 Next
                 If LinkCollection IsNot Nothing AndAlso LinkCollection.Count > 0 Then
@@ -106,6 +108,7 @@ Public Class LinksHandler
                 End If
 
             End If
+            If Not (Installerlinks Is Nothing) Then Installerlinks.Close()
         Catch ex As Exception
             MsgBox(ex.Message)
         End Try
@@ -150,6 +153,7 @@ Public Class LinksHandler
                                 End Try
 
                             End If
+                            If Not (linkIcon Is Nothing) Then linkIcon.Dispose()
 
                             If LinkCollection Is Nothing Then
                                 LinkCollection = New Collection
@@ -165,6 +169,7 @@ Public Class LinksHandler
                             End Try
 
                         End If
+                        CurrentKey.Close()
                     End If
                 Next
                 If LinkCollection IsNot Nothing AndAlso LinkCollection.Count > 0 Then
@@ -174,6 +179,7 @@ Public Class LinksHandler
                 End If
 
             End If
+            If Not (Installerlinks Is Nothing) Then Installerlinks.Close()
         Catch ex As Exception
             MsgBox(ex.Message)
         End Try

@@ -58,7 +58,7 @@ Module Utils
         Try
             key = Registry.LocalMachine.OpenSubKey("Software\NEC\NECInstaller")
             If Not key Is Nothing Then
-                IPAddress = CType(key.GetValue("CPUIP", String.Empty), String)
+                IPAddress = CType(key.GetValue(Constants.Constants.CPU_IP_KEY, String.Empty), String)
                 key.Close()
                 key = Nothing
             End If
@@ -66,7 +66,7 @@ Module Utils
             key = Registry.LocalMachine.OpenSubKey(Constants.Constants.END_USER_PRO_BASE_KEY)
             If Not key Is Nothing Then
                 ' Any stored number other than Japan (1) or UBSD (2) falls back to BSSD (0).
-                Select Case CType(key.GetValue("PhoneType", PhoneType.BSSD), Integer)
+                Select Case CType(key.GetValue(Constants.Constants.PHONETYPE_KEY, PhoneType.BSSD), Integer)
                     Case PhoneType.Japan : currentPhone = PhoneType.Japan
                     Case PhoneType.UBSD : currentPhone = PhoneType.UBSD
                     Case Else
@@ -80,17 +80,17 @@ Module Utils
             ' defaults.
             key = Registry.CurrentUser.CreateSubKey(Constants.Constants.END_USER_PRO_SETTINGS_SUBKEY)
             If Not key Is Nothing Then
-                ThisPhone.Extension = CType(key.GetValue("Extension", String.Empty), String)
+                ThisPhone.Extension = CType(key.GetValue(Constants.Constants.EXTENSION_KEY, String.Empty), String)
                 ' The per-user value overrides the machine-wide address read above, which serves
                 ' as its default.
-                IPAddress = CType(key.GetValue("CPUIP", IPAddress), String)
+                IPAddress = CType(key.GetValue(Constants.Constants.CPU_IP_KEY, IPAddress), String)
                 ' Enum.Parse accepts a member name or a number as text, so "OM_DEST_NA" and "2"
                 ' both give OM_DEST_NA. Other text throws, and Password, Port and User ID are then
                 ' left unread.
-                OM_Destination = CType(System.Convert.ToInt32([Enum].Parse(GetType(OM_DEST), CType(key.GetValue("OM_DEST_KEY", OM_DEST.OM_DEST_IPK2), String))), OM_DEST)
-                Password = CType(key.GetValue("Password", String.Empty), String)
-                Port = CType(key.GetValue("Port", Utils.DEFAULT_PORT), String)
-                UserID = CType(key.GetValue("User ID", String.Empty), String)
+                OM_Destination = CType(System.Convert.ToInt32([Enum].Parse(GetType(OM_DEST), CType(key.GetValue(Constants.Constants.OM_DEST_KEY, OM_DEST.OM_DEST_IPK2), String))), OM_DEST)
+                Password = CType(key.GetValue(Constants.Constants.PASSWORD_KEY, String.Empty), String)
+                Port = CType(key.GetValue(Constants.Constants.PORT_KEY, Utils.DEFAULT_PORT), String)
+                UserID = CType(key.GetValue(Constants.Constants.USERID_KEY, String.Empty), String)
                 key.Close()
             End If
 
@@ -122,10 +122,10 @@ Module Utils
 
             ThisPhone = New Phone()
 
-            userDir = System.Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) & "\" & Constants.Constants.COMPANY_NAME & "\" & Strings.GetString("APPLICATION_NAME")
-            myLogger = New AppLogger.Logger(Strings.GetString("APPLICATION_NAME"), userDir)
+            userDir = System.Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) & "\" & Constants.Constants.COMPANY_NAME & "\" & Strings.GetString(Strings.APPLICATION_NAME)
+            myLogger = New AppLogger.Logger(Strings.GetString(Strings.APPLICATION_NAME), userDir)
 
-            If Not Directory.Exists(userDir & Strings.GetString("TEMPLATE_DIRECTORY")) Then Directory.CreateDirectory(userDir & Strings.GetString("TEMPLATE_DIRECTORY"))
+            If Not Directory.Exists(userDir & Strings.GetString(Strings.TEMPLATE_DIRECTORY)) Then Directory.CreateDirectory(userDir & Strings.GetString(Strings.TEMPLATE_DIRECTORY))
 
             GetPreferences()
 
@@ -134,7 +134,7 @@ Module Utils
             ' left as it was gives no help engine.
             HelpEngine = New String(" "c, 255)
             ' Find out what app is associated with .CHM files
-            FindExecutable(Strings.GetString("APPLICATION_NAME") & ".chm", My.Computer.FileSystem.CurrentDirectory & "\", HelpEngine)
+            FindExecutable(Strings.GetString(Strings.APPLICATION_NAME) & ".chm", My.Computer.FileSystem.CurrentDirectory & "\", HelpEngine)
             HelpEngine = Left(HelpEngine, InStr(HelpEngine & vbNullChar, CType(vbNullChar, String)) - 1).Trim()
             If HelpEngine.Length = 0 Then Log("Help engine not found")
 
@@ -168,13 +168,13 @@ Module Utils
 
             keyCurrentlyCurrentUser = Registry.CurrentUser.CreateSubKey(Constants.Constants.END_USER_PRO_SETTINGS_SUBKEY)
             If Not keyCurrentlyCurrentUser Is Nothing Then
-                keyCurrentlyCurrentUser.SetValue("CULTURE", culture)
-                keyCurrentlyCurrentUser.SetValue("Extension", ThisPhone.Extension)
-                keyCurrentlyCurrentUser.SetValue("OM_DEST_KEY", OM_Destination)
-                keyCurrentlyCurrentUser.SetValue("Password", Password)
-                keyCurrentlyCurrentUser.SetValue("Port", Port)
-                keyCurrentlyCurrentUser.SetValue("CPUIP", IPAddress)
-                keyCurrentlyCurrentUser.SetValue("User ID", UserID)
+                keyCurrentlyCurrentUser.SetValue(Constants.Constants.CULTURE_KEY, culture)
+                keyCurrentlyCurrentUser.SetValue(Constants.Constants.EXTENSION_KEY, ThisPhone.Extension)
+                keyCurrentlyCurrentUser.SetValue(Constants.Constants.OM_DEST_KEY, OM_Destination)
+                keyCurrentlyCurrentUser.SetValue(Constants.Constants.PASSWORD_KEY, Password)
+                keyCurrentlyCurrentUser.SetValue(Constants.Constants.PORT_KEY, Port)
+                keyCurrentlyCurrentUser.SetValue(Constants.Constants.CPU_IP_KEY, IPAddress)
+                keyCurrentlyCurrentUser.SetValue(Constants.Constants.USERID_KEY, UserID)
                 keyCurrentlyCurrentUser.Close()
             End If
 

@@ -29,7 +29,7 @@ Public Class frmButton
 
     Public WriteOnly Property ButtonNumber() As Integer
         Set(ByVal value As Integer)
-            lblButton.Text = String.Format(Strings.GetString("BUTTON_NUMBER"), value)
+            lblButton.Text = String.Format(Strings.GetString(Strings.BUTTON_NUMBER), value)
         End Set
     End Property
 
@@ -68,7 +68,7 @@ Public Class frmButton
             Select Case cboFunction.SelectedIndex
                 Case Utils.FunctionEnum.FN_DSS, Utils.FunctionEnum.FN_SPEED_DIAL
                     If txtData.Text = String.Empty Then
-                        MsgBox(Strings.GetString("EXPANSION_DATA_REQUIRED"))
+                        MsgBox(Strings.GetString(Strings.EXPANSION_DATA_REQUIRED))
                         txtData.Focus()
                         Exit Sub
                     End If
@@ -93,9 +93,9 @@ Public Class frmButton
             ' E.g. Height 339, client height 300 and border 8 give 339 - 316 = 23.
             titlebarHeight = Me.Height - (Me.ClientSize.Height + borderWidth * 2)
 
-            For i = 1 To 9
-                Dim lbi As New ListBoxItem(Utils.ButtonFunctions(i - 1, 0))
-                lbi.Tag = Utils.ButtonFunctions(i - 1, 1)
+            For i = 1 To Utils.FunctionEnum.MAX_FUNCTION
+                Dim lbi As New ListBoxItem(Utils.ButtonFunctions(i - 1, Utils.FUNCTION_NAME_IDX))
+                lbi.Tag = Utils.ButtonFunctions(i - 1, Utils.FUNCTION_CODE_IDX)
                 cboFunction.Items.Add(lbi)
                 ' If no row's code matches _FunctionCode, nothing is selected, and FunctionCode
                 ' and FunctionName then fail on the missing item.

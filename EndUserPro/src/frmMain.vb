@@ -85,7 +85,7 @@ Public Class frmMain
             ' get Culture
             rkApp = Registry.LocalMachine.OpenSubKey(Constants.Constants.END_USER_PRO_SETTINGS_SUBKEY)
             If Not rkApp Is Nothing Then
-                Utils.culture = CType(rkApp.GetValue("CULTURE", String.Empty), String)
+                Utils.culture = CType(rkApp.GetValue(CULTURE_KEY, String.Empty), String)
                 rkApp.Close()
             End If
 
@@ -109,7 +109,7 @@ Public Class frmMain
             Dim procs As Process() = Process.GetProcessesByName(Process_Name)
             If procs.Length > 1 Then
                 ' Display message.
-                MessageBox.Show(String.Format(Strings.GetString("PREVIOUS_INSTANCE"), Strings.GetString("APPLICATION_NAME")), Strings.GetString("APPLICATION_NAME"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+                MessageBox.Show(String.Format(Strings.GetString(Strings.PREVIOUS_INSTANCE), Strings.GetString(Strings.APPLICATION_NAME)), Strings.GetString(Strings.APPLICATION_NAME), MessageBoxButtons.OK, MessageBoxIcon.Error)
                 ' Close the process.
                 End
             End If
@@ -135,7 +135,7 @@ Public Class frmMain
             End Select
 
             ' Links Handler
-            Me.LinksHandler = New LinksHandler.LinksHandler(Me.mnuLinks, Strings.GetString("APPLICATION_NAME"))
+            Me.LinksHandler = New LinksHandler.LinksHandler(Me.mnuLinks, Strings.GetString(Strings.APPLICATION_NAME))
 
             ' Get border width and titlebar height
             Me.borderWidth = CInt(((Me.Width - Me.ClientSize.Width) / 2))
@@ -322,7 +322,7 @@ Public Class frmMain
             Dim printDialog As New PrintDialog
             printDialog.Document = printDoc
             If printDialog.ShowDialog() = DialogResult.OK Then
-                Dim docName As String = String.Format(Strings.GetString("TEMPLATE_TITLE"), Utils.ThisPhone.Extension)
+                Dim docName As String = String.Format(Strings.GetString(Strings.TEMPLATE_TITLE), Utils.ThisPhone.Extension)
                 printDoc.DocumentName = docName
                 printDoc.Print()
             End If
@@ -338,9 +338,9 @@ Public Class frmMain
 
         Try
             Dim ofd As New OpenFileDialog
-            ofd.InitialDirectory = Utils.userDir & Strings.GetString("TEMPLATE_DIRECTORY")
-            ofd.DefaultExt = Strings.GetString("DOT_DAT")
-            ofd.Filter = Strings.GetString("DAT_FILES")
+            ofd.InitialDirectory = Utils.userDir & Strings.GetString(Strings.TEMPLATE_DIRECTORY)
+            ofd.DefaultExt = Strings.GetString(Strings.DOT_DAT)
+            ofd.Filter = Strings.GetString(Strings.DAT_FILES)
             ofd.RestoreDirectory = True
             Dim dres As DialogResult = ofd.ShowDialog(Me)
             If dres = Windows.Forms.DialogResult.OK Then
@@ -377,10 +377,10 @@ Public Class frmMain
 
         Try
             Dim sfd As New SaveFileDialog
-            sfd.InitialDirectory = Utils.userDir & Strings.GetString("TEMPLATE_DIRECTORY")
+            sfd.InitialDirectory = Utils.userDir & Strings.GetString(Strings.TEMPLATE_DIRECTORY)
             sfd.FileName = Utils.ThisPhone.Extension
-            sfd.DefaultExt = Strings.GetString("DOT_DAT")
-            sfd.Filter = Strings.GetString("DAT_FILES")
+            sfd.DefaultExt = Strings.GetString(Strings.DOT_DAT)
+            sfd.Filter = Strings.GetString(Strings.DAT_FILES)
             sfd.RestoreDirectory = True
             Dim dres As DialogResult = sfd.ShowDialog(Me)
             If dres = Windows.Forms.DialogResult.OK Then
@@ -402,8 +402,8 @@ Public Class frmMain
 
         Try
             Dim mySubBuild As String = String.Empty
-            mySubBuild = " RC 1 "
-            MsgBox(Strings.GetString("VERSION") & Application.ProductVersion & mySubBuild & vbCrLf & Strings.GetString("COPYRIGHT_NOTICE"), MsgBoxStyle.Information, String.Format(Strings.GetString("ABOUT"), Strings.GetString("APPLICATION_NAME")))
+            mySubBuild = ReleaseCandidate
+            MsgBox(Strings.GetString(Strings.VERSION) & Application.ProductVersion & mySubBuild & vbCrLf & Strings.GetString(Strings.COPYRIGHT_NOTICE), MsgBoxStyle.Information, String.Format(Strings.GetString(Strings.ABOUT), Strings.GetString(Strings.APPLICATION_NAME)))
 
         Catch ex As Exception
             Utils.Log("mnuHelp_About_Click: " & ex.Message)
@@ -416,11 +416,11 @@ Public Class frmMain
         Try
             If Utils.HelpEngine.Length = 0 Then
 
-                MessageBox.Show(Strings.GetString("FRMMAIN_MNUHLPCNTSCLICK_MSGBOX"), Strings.GetString("APPLICATION_NAME"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                MessageBox.Show(Strings.GetString(Strings.FRMMAIN_MNUHLPCNTSCLICK_MSGBOX), Strings.GetString(Strings.APPLICATION_NAME), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
 
             Else
 
-                Shell(Utils.HelpEngine & " """ & My.Computer.FileSystem.CurrentDirectory & "\" & Strings.GetString("APPLICATION_NAME") & ".chm""", AppWinStyle.MaximizedFocus)
+                Shell(Utils.HelpEngine & " """ & My.Computer.FileSystem.CurrentDirectory & "\" & Strings.GetString(Strings.APPLICATION_NAME) & ".chm""", AppWinStyle.MaximizedFocus)
 
             End If
 
@@ -630,9 +630,9 @@ Public Class frmMain
                 Case OM_STATES.REGISTER
                     rc = Me.om.Register(Utils.IPAddress, Utils.Port, False, CUInt(Utils.OM_Destination), Utils.UserID, Utils.Password)
 
-                    If Not rc = 1 Then
+                    If Not rc = OMLib.OM_OK Then
                         Me.currentOM_State = OM_STATES.IDLE
-                        MsgTxt = FormatErrorMsg("FUNCTION_REGISTER", rc)
+                        MsgTxt = FormatErrorMsg(Strings.FUNCTION_REGISTER, rc)
                         MsgBox(MsgTxt)
                         Utils.Log(MsgTxt)
                         Me.AbortDownload()
@@ -648,9 +648,9 @@ Public Class frmMain
                 Case OM_STATES.REQUEST_FUNCTIONS
                     rc = Me.om.GetProgrammableKeys(Utils.ThisPhone.Extension)
 
-                    If Not rc = 1 Then
+                    If Not rc = OMLib.OM_OK Then
                         Me.currentOM_State = OM_STATES.IDLE
-                        MsgTxt = FormatErrorMsg("FUNCTION_GETPROGRAMMABLEKEYS", rc)
+                        MsgTxt = FormatErrorMsg(Strings.FUNCTION_GETPROGRAMMABLEKEYS, rc)
                         MsgBox(MsgTxt)
                         Utils.Log(MsgTxt)
                         Me.AbortDownload()
@@ -666,9 +666,9 @@ Public Class frmMain
                 Case OM_STATES.REQUEST_NAME
                     rc = Me.om.GetExtensionName(Utils.ThisPhone.Extension)
 
-                    If Not rc = 1 Then
+                    If Not rc = OMLib.OM_OK Then
                         Me.currentOM_State = OM_STATES.IDLE
-                        MsgTxt = FormatErrorMsg("FUNCTION_GETEXTENSIONNAME", rc)
+                        MsgTxt = FormatErrorMsg(Strings.FUNCTION_GETEXTENSIONNAME, rc)
                         MsgBox(MsgTxt)
                         Utils.Log(MsgTxt)
                         Me.AbortDownload()
@@ -691,9 +691,9 @@ Public Class frmMain
                     bDefs(0) = bDef
                     rc = Me.om.SetProgrammableKeys(Utils.ThisPhone.Extension, bDefs)
 
-                    If Not rc = 1 Then
+                    If Not rc = OMLib.OM_OK Then
                         Me.currentOM_State = OM_STATES.IDLE
-                        MsgTxt = FormatErrorMsg("FUNCTION_SETPROGRAMMABLEKEYS", rc)
+                        MsgTxt = FormatErrorMsg(Strings.FUNCTION_SETPROGRAMMABLEKEYS, rc)
                         MsgBox(MsgTxt)
                         Utils.Log(MsgTxt)
                     Else
@@ -708,9 +708,9 @@ Public Class frmMain
                 Case OM_STATES.SET_LANGUAGE
                     rc = Me.om.SetDisplayLanguage(Utils.ThisPhone.Extension, CUInt(Utils.ThisPhone.Language))
 
-                    If Not rc = 1 Then
+                    If Not rc = OMLib.OM_OK Then
                         Me.currentOM_State = OM_STATES.IDLE
-                        MsgTxt = FormatErrorMsg("FUNCTION_SETDISPLAYLANGUAGE", rc)
+                        MsgTxt = FormatErrorMsg(Strings.FUNCTION_SETDISPLAYLANGUAGE, rc)
                         MsgBox(MsgTxt)
                         Utils.Log(MsgTxt)
                     Else
@@ -725,9 +725,9 @@ Public Class frmMain
                 Case OM_STATES.SET_NAME
                     rc = Me.om.SetExtensionName(Utils.ThisPhone.Extension, Utils.ThisPhone.ExtensionName)
 
-                    If Not rc = 1 Then
+                    If Not rc = OMLib.OM_OK Then
                         Me.currentOM_State = OM_STATES.IDLE
-                        MsgTxt = FormatErrorMsg("FUNCTION_SETEXTENSIONNAME", rc)
+                        MsgTxt = FormatErrorMsg(Strings.FUNCTION_SETEXTENSIONNAME, rc)
                         MsgBox(MsgTxt)
                         Utils.Log(MsgTxt)
                     Else
@@ -744,7 +744,7 @@ Public Class frmMain
                     ' count programmable functions
                     Dim fidx As Integer = 0
                     Dim ncnt As Integer = 0
-                    For fidx = 1 To 40
+                    For fidx = 1 To Utils.MAX_BUTTONS
                         If Utils.ThisPhone.FunctionButtons(fidx - 1).Programmable = True Then
                             ncnt = ncnt + 1
                         End If
@@ -754,7 +754,7 @@ Public Class frmMain
                     If (ncnt > 0) Then
                         Dim bDefs(ncnt - 1) As ButtonDef
                         ncnt = 0
-                        For fidx = 1 To 40
+                        For fidx = 1 To Utils.MAX_BUTTONS
                             If Utils.ThisPhone.FunctionButtons(fidx - 1).Programmable Then
                                 Dim bDef As New ButtonDef
                                 bDef.ButtonNo = CUInt(Utils.ThisPhone.FunctionButtons(fidx - 1).ButtonNumber)
@@ -767,9 +767,9 @@ Public Class frmMain
                         Next
                         rc = Me.om.SetProgrammableKeys(Utils.ThisPhone.Extension, bDefs)
 
-                        If Not rc = 1 Then
+                        If Not rc = OMLib.OM_OK Then
                             Me.currentOM_State = OM_STATES.IDLE
-                            MsgTxt = FormatErrorMsg("FUNCTION_SETPROGRAMMABLEKEYS", rc)
+                            MsgTxt = FormatErrorMsg(Strings.FUNCTION_SETPROGRAMMABLEKEYS, rc)
                             MsgBox(MsgTxt)
                             Utils.Log(MsgTxt)
                         Else
@@ -787,9 +787,9 @@ Public Class frmMain
                 Case OM_STATES.UPLOAD_NAME
                     rc = Me.om.SetExtensionName(Utils.ThisPhone.Extension, Utils.ThisPhone.ExtensionName)
 
-                    If Not rc = 1 Then
+                    If Not rc = OMLib.OM_OK Then
                         Me.currentOM_State = OM_STATES.IDLE
-                        MsgTxt = FormatErrorMsg("FUNCTION_SETEXTENSIONNAME", rc)
+                        MsgTxt = FormatErrorMsg(Strings.FUNCTION_SETEXTENSIONNAME, rc)
                         MsgBox(MsgTxt)
                         Utils.Log(MsgTxt)
                     Else
@@ -805,9 +805,9 @@ Public Class frmMain
                 Case OM_STATES.WAIT_FUNCTIONS, OM_STATES.WAIT_NAME, OM_STATES.WAIT_REGISTER
                     loopCount = loopCount + 1
 
-                    If loopCount = 100 Then
+                    If loopCount = Utils.TIMEOUT Then
                         loopCount = 0
-                        MsgTxt = String.Format(Strings.GetString("OM_TIMEOUT"), Me.currentOM_State.ToString)
+                        MsgTxt = String.Format(Strings.GetString(Strings.OM_TIMEOUT), Me.currentOM_State.ToString)
                         Me.currentOM_State = OM_STATES.IDLE
                         Me.Cursor = Me.myCursor
                         MsgBox(MsgTxt)
@@ -845,23 +845,23 @@ Public Class frmMain
                 Dim logFunctionId As Boolean = False
                 Dim MsgTxt As String
 
-                If Not rc = 1 Then
+                If Not rc = OMLib.OM_OK Then
 
                     Select Case funcId
                         Case 11
-                            funcName = "FUNCTION_REGISTER"
+                            funcName = Strings.FUNCTION_REGISTER
                         Case 61
-                            funcName = "FUNCTION_GETEXTENSIONNAME"
+                            funcName = Strings.FUNCTION_GETEXTENSIONNAME
                         Case 62
-                            funcName = "FUNCTION_SETEXTENSIONNAME"
+                            funcName = Strings.FUNCTION_SETEXTENSIONNAME
                         Case 71
-                            funcName = "FUNCTION_GETPROGRAMMABLEKEYS"
+                            funcName = Strings.FUNCTION_GETPROGRAMMABLEKEYS
                         Case 72
-                            funcName = "FUNCTION_SETPROGRAMMABLEKEYS"
+                            funcName = Strings.FUNCTION_SETPROGRAMMABLEKEYS
                         Case 192
-                            funcName = "FUNCTION_SETDISPLAYLANGUAGE"
+                            funcName = Strings.FUNCTION_SETDISPLAYLANGUAGE
                         Case Else
-                            funcName = "FUNCTION_UNKNOWN"
+                            funcName = Strings.FUNCTION_UNKNOWN
                             logFunctionId = True
                     End Select
 
@@ -890,14 +890,14 @@ Public Class frmMain
                         Case OM_STATES.WAIT_REGISTER
                             Me.RefreshPhone()
                         Case OM_STATES.WAIT_SET_FUNCTION
-                            MsgBox(Strings.GetString("FUNCTION_CHANGED"))
+                            MsgBox(Strings.GetString(Strings.FUNCTION_CHANGED))
                             Me.currentOM_State = OM_STATES.IDLE
                             Me.RefreshPhone()
                         Case OM_STATES.WAIT_SET_LANGUAGE
-                            MsgBox(Strings.GetString("LANGUAGE_CHANGED"))
+                            MsgBox(Strings.GetString(Strings.LANGUAGE_CHANGED))
                             Me.currentOM_State = OM_STATES.IDLE
                         Case OM_STATES.WAIT_SET_NAME
-                            MsgBox(Strings.GetString("NAME_CHANGED"))
+                            MsgBox(Strings.GetString(Strings.NAME_CHANGED))
                             Me.currentOM_State = OM_STATES.IDLE
                             Me.RefreshPhone()
                         Case OM_STATES.WAIT_UPLOAD_NAME
@@ -932,8 +932,8 @@ Public Class frmMain
                 ' restore cursor
                 Me.Cursor = Me.myCursor
 
-                If Not rc = 1 Then
-                    Dim msgTxt As String = FormatErrorMsg("FUNCTION_GETEXTENSIONNAME", rc)
+                If Not rc = OMLib.OM_OK Then
+                    Dim msgTxt As String = FormatErrorMsg(Strings.FUNCTION_GETEXTENSIONNAME, rc)
                     MsgBox(msgTxt)
                     Utils.Log(msgTxt)
                     Exit Sub
@@ -970,8 +970,8 @@ Public Class frmMain
                 ' restore cursor
                 Me.Cursor = Me.myCursor
 
-                If Not rc = 1 Then
-                    Dim msgTxt As String = FormatErrorMsg("FUNCTION_GETPROGRAMMABLEKEYS", rc)
+                If Not rc = OMLib.OM_OK Then
+                    Dim msgTxt As String = FormatErrorMsg(Strings.FUNCTION_GETPROGRAMMABLEKEYS, rc)
                     MsgBox(msgTxt)
                     Utils.Log(msgTxt)
                     Me.AbortDownload()
@@ -984,15 +984,15 @@ Public Class frmMain
                     For i = 1 To keys.Length
 
                         ' sanity check button idx
-                        If (i > 40) Then
+                        If (i > Utils.MAX_BUTTONS) Then
                             Exit For
                         End If
 
                         ' get function idx
                         For Each fname In [Enum].GetNames(GetType(Utils.FunctionEnum))
                             j = CType([Enum].Parse(GetType(Utils.FunctionEnum), fname), Integer)
-                            If (j < 9) Then
-                                If (ButtonFunctions(j, 1) = keys(i - 1).FunctionNo) Then
+                            If (j < FunctionEnum.MAX_FUNCTION) Then
+                                If (ButtonFunctions(j, FUNCTION_CODE_IDX) = keys(i - 1).FunctionNo) Then
                                     Exit For
                                 End If
                             End If
@@ -1001,10 +1001,10 @@ Public Class frmMain
                         ' load data
                         Utils.ThisPhone.FunctionButtons(i - 1).FunctionCode = keys(i - 1).FunctionNo
                         If keys(i - 1).FunctionName = String.Empty Then
-                            If (j < 9) Then
-                                If ButtonFunctions(j, 1) = keys(i - 1).FunctionNo Then
-                                    Utils.ThisPhone.FunctionButtons(i - 1).FunctionName = ButtonFunctions(j, 0)
-                                    Utils.ThisPhone.FunctionButtons(i - 1).FunctionAbbr = ButtonFunctions(j, 2)
+                            If (j < FunctionEnum.MAX_FUNCTION) Then
+                                If ButtonFunctions(j, FUNCTION_CODE_IDX) = keys(i - 1).FunctionNo Then
+                                    Utils.ThisPhone.FunctionButtons(i - 1).FunctionName = ButtonFunctions(j, FUNCTION_NAME_IDX)
+                                    Utils.ThisPhone.FunctionButtons(i - 1).FunctionAbbr = ButtonFunctions(j, FUNCTION_ABBREVIATION_IDX)
                                 End If
 
                             End If
@@ -1027,7 +1027,7 @@ Public Class frmMain
                 End If
 
                 ' clear offline state once the keys have arrived
-                If rc = 1 Then Utils.RunningOffline = False
+                If rc = OMLib.OM_OK Then Utils.RunningOffline = False
                 If Not Me.phoneControl Is Nothing Then
                     Me.UpdatePhoneControl()
                 End If
@@ -1075,9 +1075,9 @@ Public Class frmMain
                     Dim ndx As Integer = 0
                     For Each fname As String In [Enum].GetNames(GetType(Utils.FunctionEnum))
                         ndx = Convert.ToInt32([Enum].Parse(GetType(Utils.FunctionEnum), fname))
-                        If (ndx < 9) Then
-                            If ButtonFunctions(ndx, 1) = frmBtn.FunctionCode Then
-                                Utils.ThisPhone.FunctionButtons(buttonNumber - 1).FunctionAbbr = ButtonFunctions(ndx, 2)
+                        If (ndx < FunctionEnum.MAX_FUNCTION) Then
+                            If ButtonFunctions(ndx, FUNCTION_CODE_IDX) = frmBtn.FunctionCode Then
+                                Utils.ThisPhone.FunctionButtons(buttonNumber - 1).FunctionAbbr = ButtonFunctions(ndx, FUNCTION_ABBREVIATION_IDX)
                                 Exit For
                             End If
                         End If
@@ -1092,7 +1092,7 @@ Public Class frmMain
                     End If
                 End If
             Else
-                MsgBox(Strings.GetString("BUTTON_DENIED"))
+                MsgBox(Strings.GetString(Strings.BUTTON_DENIED))
             End If
 
         Catch ex As Exception
@@ -1133,37 +1133,37 @@ Public Class frmMain
             Dim LocalErrorMsg As String = String.Empty
 
             Select Case rc
-                Case 100
-                    LocalErrorMsg = Strings.GetString("INVALID_PARAMETER")
-                Case 101
-                    LocalErrorMsg = Strings.GetString("PARAMETER_OUT_OF_RANGE")
-                Case 200
-                    LocalErrorMsg = Strings.GetString("DATA_NOT_FOUND")
-                Case 201
-                    LocalErrorMsg = Strings.GetString("TIMEOUT")
-                Case 202
-                    LocalErrorMsg = Strings.GetString("LOGIN_FAILURE")
-                Case 203
-                    LocalErrorMsg = Strings.GetString("CONNECTION_LIMIT_EXCEEDED")
-                Case 204
-                    LocalErrorMsg = Strings.GetString("INCORRECT_PROTOCOL_VERSION")
-                Case 205
-                    LocalErrorMsg = Strings.GetString("INCORRECT_DESTINATION")
-                Case 206
-                    LocalErrorMsg = Strings.GetString("INCORRECT_CYGNUS_VERSION")
-                Case 300
-                    LocalErrorMsg = Strings.GetString("AUTHORIZATION_ERROR")
-                Case 400
-                    LocalErrorMsg = Strings.GetString("CALLBACK_ERROR")
-                Case 800
-                    LocalErrorMsg = Strings.GetString("CYGNUS_ERROR")
-                Case 900
-                    LocalErrorMsg = Strings.GetString("API_ERROR")
+                Case OMErrorCodes.ParamSetting
+                    LocalErrorMsg = Strings.GetString(Strings.INVALID_PARAMETER)
+                Case OMErrorCodes.ParamRange
+                    LocalErrorMsg = Strings.GetString(Strings.PARAMETER_OUT_OF_RANGE)
+                Case OMErrorCodes.NotFound
+                    LocalErrorMsg = Strings.GetString(Strings.DATA_NOT_FOUND)
+                Case OMErrorCodes.Timeout
+                    LocalErrorMsg = Strings.GetString(Strings.TIMEOUT)
+                Case OMErrorCodes.NotLogin
+                    LocalErrorMsg = Strings.GetString(Strings.LOGIN_FAILURE)
+                Case OMErrorCodes.Over
+                    LocalErrorMsg = Strings.GetString(Strings.CONNECTION_LIMIT_EXCEEDED)
+                Case OMErrorCodes.ProtocolVersion
+                    LocalErrorMsg = Strings.GetString(Strings.INCORRECT_PROTOCOL_VERSION)
+                Case OMErrorCodes.Destination
+                    LocalErrorMsg = Strings.GetString(Strings.INCORRECT_DESTINATION)
+                Case OMErrorCodes.CygnusVersion
+                    LocalErrorMsg = Strings.GetString(Strings.INCORRECT_CYGNUS_VERSION)
+                Case OMErrorCodes.Authority
+                    LocalErrorMsg = Strings.GetString(Strings.AUTHORIZATION_ERROR)
+                Case OMErrorCodes.Reject
+                    LocalErrorMsg = Strings.GetString(Strings.CALLBACK_ERROR)
+                Case OMErrorCodes.Server
+                    LocalErrorMsg = Strings.GetString(Strings.CYGNUS_ERROR)
+                Case OMErrorCodes.ApiInside
+                    LocalErrorMsg = Strings.GetString(Strings.API_ERROR)
                 Case Else
-                    LocalErrorMsg = Strings.GetString("UNKNOWN_ERROR")
+                    LocalErrorMsg = Strings.GetString(Strings.UNKNOWN_ERROR)
             End Select
 
-            ErrorMsg = String.Format(Strings.GetString("FUNCTION_FAILED"), Strings.GetString(OMfunction), rc, LocalErrorMsg)
+            ErrorMsg = String.Format(Strings.GetString(Strings.FUNCTION_FAILED), Strings.GetString(OMfunction), rc, LocalErrorMsg)
 
         Catch ex As Exception
             Utils.Log("FormatErrorMsg: " & ex.Message)
@@ -1207,7 +1207,7 @@ Public Class frmMain
                     Me.tmrOM.Start()
                     Me.Text = Me.myTitle
                 Else
-                    Me.Text = Me.myTitle & Strings.GetString("OFFLINE")
+                    Me.Text = Me.myTitle & Strings.GetString(Strings.OFFLINE)
                 End If
             End If
             setupForm.Dispose()
@@ -1311,24 +1311,24 @@ Public Class frmMain
 
             Dim withAddon As String = String.Empty
             If Me.withAddOnModule Then
-                withAddon = Strings.GetString("WITH_ADD_ON_MODULE")
+                withAddon = Strings.GetString(Strings.WITH_ADD_ON_MODULE)
             End If
 
-            e.Graphics.DrawString(String.Format(Strings.GetString("PHONE_TYPE"), Me.buttonCount, withAddon), font, System.Drawing.Brushes.Black, lm, tm)
+            e.Graphics.DrawString(String.Format(Strings.GetString(Strings.PHONE_TYPE), Me.buttonCount, withAddon), font, System.Drawing.Brushes.Black, lm, tm)
             tm += lineheight
-            e.Graphics.DrawString(String.Format(Strings.GetString("EXTENSION"), Utils.ThisPhone.Extension), font, System.Drawing.Brushes.Black, lm, tm)
+            e.Graphics.DrawString(String.Format(Strings.GetString(Strings.EXTENSION), Utils.ThisPhone.Extension), font, System.Drawing.Brushes.Black, lm, tm)
             tm += lineheight
-            e.Graphics.DrawString(String.Format(Strings.GetString("NAME"), Utils.ThisPhone.ExtensionName), font, System.Drawing.Brushes.Black, lm, tm)
+            e.Graphics.DrawString(String.Format(Strings.GetString(Strings.NAME), Utils.ThisPhone.ExtensionName), font, System.Drawing.Brushes.Black, lm, tm)
             tm += lineheight
-            e.Graphics.DrawString(String.Format(Strings.GetString("LANGUAGE"), Utils.ThisPhone.LanguageName), font, System.Drawing.Brushes.Black, lm, tm)
+            e.Graphics.DrawString(String.Format(Strings.GetString(Strings.LANGUAGE), Utils.ThisPhone.LanguageName), font, System.Drawing.Brushes.Black, lm, tm)
             tm += lineheight
 
             Dim bNum As Integer = 0
             For bNum = 1 To Me.buttonCount
-                If Utils.ThisPhone.FunctionButtons(bNum - 1).Programmable And Not Utils.ThisPhone.FunctionButtons(bNum - 1).FunctionCode = Utils.ButtonFunctions(0, 1) Then
-                    e.Graphics.DrawString(String.Format(Strings.GetString("BUTTON"), Utils.ThisPhone.FunctionButtons(bNum - 1).ButtonNumber, Utils.ThisPhone.FunctionButtons(bNum - 1).FunctionName, Utils.ThisPhone.FunctionButtons(bNum - 1).ExpansionData), font, System.Drawing.Brushes.Black, lm, tm)
+                If Utils.ThisPhone.FunctionButtons(bNum - 1).Programmable And Not Utils.ThisPhone.FunctionButtons(bNum - 1).FunctionCode = Utils.ButtonFunctions(0, Utils.FUNCTION_CODE_IDX) Then
+                    e.Graphics.DrawString(String.Format(Strings.GetString(Strings.BUTTON), Utils.ThisPhone.FunctionButtons(bNum - 1).ButtonNumber, Utils.ThisPhone.FunctionButtons(bNum - 1).FunctionName, Utils.ThisPhone.FunctionButtons(bNum - 1).ExpansionData), font, System.Drawing.Brushes.Black, lm, tm)
                 Else
-                    e.Graphics.DrawString(String.Format(Strings.GetString("BUTTON"), Utils.ThisPhone.FunctionButtons(bNum - 1).ButtonNumber, String.Empty, Utils.ThisPhone.FunctionButtons(bNum - 1).ExpansionData), font, System.Drawing.Brushes.Black, lm, tm)
+                    e.Graphics.DrawString(String.Format(Strings.GetString(Strings.BUTTON), Utils.ThisPhone.FunctionButtons(bNum - 1).ButtonNumber, String.Empty, Utils.ThisPhone.FunctionButtons(bNum - 1).ExpansionData), font, System.Drawing.Brushes.Black, lm, tm)
                 End If
                 tm += lineheight
             Next
@@ -1341,7 +1341,7 @@ Public Class frmMain
                     maxAddon = 40
                 End If
                 For bNum = 25 To maxAddon
-                    e.Graphics.DrawString(String.Format(Strings.GetString("BUTTON"), Utils.ThisPhone.FunctionButtons(bNum - 1).ButtonNumber, Utils.ThisPhone.FunctionButtons(bNum - 1).FunctionName, Utils.ThisPhone.FunctionButtons(bNum - 1).ExpansionData), font, System.Drawing.Brushes.Black, lm, tm)
+                    e.Graphics.DrawString(String.Format(Strings.GetString(Strings.BUTTON), Utils.ThisPhone.FunctionButtons(bNum - 1).ButtonNumber, Utils.ThisPhone.FunctionButtons(bNum - 1).FunctionName, Utils.ThisPhone.FunctionButtons(bNum - 1).ExpansionData), font, System.Drawing.Brushes.Black, lm, tm)
                     tm += lineheight
                 Next
 
@@ -1385,10 +1385,10 @@ Public Class frmMain
                 CType(Me.phoneControl, PhoneProgram.IPhoneControl).SetName(Utils.ThisPhone.Extension, Utils.ThisPhone.ExtensionName)
                 ' set functions
                 Dim bNum As Integer = 1
-                For bNum = 1 To 40
+                For bNum = 1 To Utils.MAX_BUTTONS
                     If Utils.ThisPhone.FunctionButtons(bNum - 1).Programmable = False Then
                         CType(Me.phoneControl, PhoneProgram.IPhoneControl).SetFunctionLabel(bNum, "X")
-                    ElseIf Utils.ThisPhone.FunctionButtons(bNum - 1).Programmable And Not Utils.ThisPhone.FunctionButtons(bNum - 1).FunctionCode = Utils.ButtonFunctions(0, 1) Then
+                    ElseIf Utils.ThisPhone.FunctionButtons(bNum - 1).Programmable And Not Utils.ThisPhone.FunctionButtons(bNum - 1).FunctionCode = Utils.ButtonFunctions(0, Utils.FUNCTION_CODE_IDX) Then
                         CType(Me.phoneControl, PhoneProgram.IPhoneControl).SetFunctionLabel(bNum, Utils.ThisPhone.FunctionButtons(bNum - 1).FunctionAbbr)
                     Else
                         CType(Me.phoneControl, PhoneProgram.IPhoneControl).SetFunctionLabel(bNum, String.Empty)
@@ -1397,9 +1397,9 @@ Public Class frmMain
 
                 ' set offline or online
                 If Not Utils.RunningOffline Then
-                    CType(Me.phoneControl, PhoneProgram.IPhoneControl).WriteText(Strings.GetString("ONLINE"))
+                    CType(Me.phoneControl, PhoneProgram.IPhoneControl).WriteText(Strings.GetString(Strings.ONLINE))
                 Else
-                    CType(Me.phoneControl, PhoneProgram.IPhoneControl).WriteText(Strings.GetString("OFFLINE"))
+                    CType(Me.phoneControl, PhoneProgram.IPhoneControl).WriteText(Strings.GetString(Strings.OFFLINE))
                 End If
             End If
 

@@ -252,7 +252,7 @@ Public Class frmSetup
         Try
             ' Choosing offline with no address skips every remaining check.
             If txtIP.Text.Length = 0 Then
-                If MsgBox(Strings.GetString("FRMSETUP_CHECKVALUES_MSGBOX1a"), MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
+                If MsgBox(Strings.GetString(Strings.FRMSETUP_CHECKVALUES_MSGBOX1a), MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
                     _runOffline = True
                     Return True
                 Else
@@ -282,7 +282,7 @@ Public Class frmSetup
                     Me.Cursor = oldCursor
                 Catch ex As Exception
                     Me.Cursor = oldCursor
-                    MsgBox(Strings.GetString("FRMSETUP_CHECKVALUES_MSGBOX1b"))
+                    MsgBox(Strings.GetString(Strings.FRMSETUP_CHECKVALUES_MSGBOX1b))
                     txtIP.Focus()
                     Return retVal
                 End Try
@@ -292,23 +292,23 @@ Public Class frmSetup
             ' Only emptiness is tested here; typed input is limited to digits by
             ' txtNumeric_KeyPress.
             If txtPort.Text.Length = 0 Then
-                MsgBox(Strings.GetString("FRMSETUP_CHECKVALUES_MSGBOX2"))
+                MsgBox(Strings.GetString(Strings.FRMSETUP_CHECKVALUES_MSGBOX2))
                 txtPort.Focus()
                 Return retVal
             End If
             ' The user ID is required only once the hidden row has been revealed.
             If txtID.Visible AndAlso txtID.Text.Length = 0 Then
-                MsgBox(Strings.GetString("FRMSETUP_CHECKVALUES_MSGBOX3"))
+                MsgBox(Strings.GetString(Strings.FRMSETUP_CHECKVALUES_MSGBOX3))
                 txtID.Focus()
                 Return retVal
             End If
             If txtPassword.Text.Length = 0 Then
-                MsgBox(Strings.GetString("FRMSETUP_CHECKVALUES_MSGBOX4"))
+                MsgBox(Strings.GetString(Strings.FRMSETUP_CHECKVALUES_MSGBOX4))
                 txtPassword.Focus()
                 Return retVal
             End If
             If txtExtension.Text.Length = 0 Then
-                MsgBox(Strings.GetString("FRMSETUP_CHECKVALUES_MSGBOX5"))
+                MsgBox(Strings.GetString(Strings.FRMSETUP_CHECKVALUES_MSGBOX5))
                 txtExtension.Focus()
                 Return retVal
             End If

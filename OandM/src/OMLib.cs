@@ -496,7 +496,7 @@ namespace OandM
             {
                 Log("Register Error: " + ex.Message);
             }
-            return 900;
+            return (int)OMErrorCodes.ApiInside;
         }
         public int GetServiceCodes()
         {
@@ -508,7 +508,7 @@ namespace OandM
             {
                 Log("GetServiceCodes Error: " + ex.Message);
             }
-            return 900;
+            return (int)OMErrorCodes.ApiInside;
         }
         public int GetTrunkDefinitions()
         {
@@ -537,7 +537,7 @@ namespace OandM
         /// </summary>
         public int SetExtensionName(String extNo, String name)
         {
-            int rc = 900;
+            int rc = (int)OMErrorCodes.ApiInside;
             IntPtr Name = IntPtr.Zero;
             IntPtr Wide = IntPtr.Zero;
             try
@@ -1077,7 +1077,7 @@ namespace OandM
                         {
                             exts.Add(ext);
                         }
-                        data = new IntPtr(data.ToInt64() + 9);
+                        data = new IntPtr(data.ToInt64() + OM_STR_EXTNO);
                     }
                 }
                 else
@@ -1117,7 +1117,7 @@ namespace OandM
                         {
                             exts.Add(ext);
                         }
-                        data = new IntPtr(data.ToInt64() + 9);
+                        data = new IntPtr(data.ToInt64() + OM_STR_EXTNO);
                     }
                 }
                 else

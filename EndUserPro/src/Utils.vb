@@ -87,7 +87,7 @@ Module Utils
                 ' Enum.Parse accepts a member name or a number as text, so "OM_DEST_NA" and "2"
                 ' both give OM_DEST_NA. Other text throws, and Password, Port and User ID are then
                 ' left unread.
-                OM_Destination = CType(System.Convert.ToInt32([Enum].Parse(GetType(OM_DEST), CType(key.GetValue(Constants.Constants.OM_DEST_KEY, OM_DEST.OM_DEST_IPK2), String))), OM_DEST)
+                OM_Destination = CType([Enum].Parse(GetType(OM_DEST), CType(key.GetValue(Constants.Constants.OM_DEST_KEY, OM_DEST.OM_DEST_IPK2), String)), OM_DEST)
                 Password = CType(key.GetValue(Constants.Constants.PASSWORD_KEY, String.Empty), String)
                 Port = CType(key.GetValue(Constants.Constants.PORT_KEY, Utils.DEFAULT_PORT), String)
                 UserID = CType(key.GetValue(Constants.Constants.USERID_KEY, String.Empty), String)
@@ -116,7 +116,7 @@ Module Utils
                     ButtonFunctions(thisAPIEnumNo, FUNCTION_NAME_IDX) = Strings.GetString(thisAPIEnumName)
                     ' The abbreviation key is the enum name plus "_ABBR", so FN_DND_ABBR gives
                     ' "DND".
-                    ButtonFunctions(thisAPIEnumNo, FUNCTION_ABBREVIATION_IDX) = Strings.GetString(thisAPIEnumName & CType("_ABBR", String))
+                    ButtonFunctions(thisAPIEnumNo, FUNCTION_ABBREVIATION_IDX) = Strings.GetString(thisAPIEnumName & "_ABBR")
                 End If
             Next thisAPIEnumName
 
@@ -135,7 +135,7 @@ Module Utils
             HelpEngine = New String(" "c, 255)
             ' Find out what app is associated with .CHM files
             FindExecutable(Strings.GetString(Strings.APPLICATION_NAME) & ".chm", My.Computer.FileSystem.CurrentDirectory & "\", HelpEngine)
-            HelpEngine = Left(HelpEngine, InStr(HelpEngine & vbNullChar, CType(vbNullChar, String)) - 1).Trim()
+            HelpEngine = Left(HelpEngine, InStr(HelpEngine & vbNullChar, vbNullChar) - 1).Trim()
             If HelpEngine.Length = 0 Then Log("Help engine not found")
 
         Catch ex As Exception

@@ -401,9 +401,7 @@ Public Class frmMain
     Private Sub mnuHelp_About_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuHelp_About.Click
 
         Try
-            Dim mySubBuild As String = String.Empty
-            mySubBuild = ReleaseCandidate
-            MsgBox(Strings.GetString(Strings.VERSION) & Application.ProductVersion & mySubBuild & vbCrLf & Strings.GetString(Strings.COPYRIGHT_NOTICE), MsgBoxStyle.Information, String.Format(Strings.GetString(Strings.ABOUT), Strings.GetString(Strings.APPLICATION_NAME)))
+            MsgBox(Strings.GetString(Strings.VERSION) & Application.ProductVersion & ReleaseCandidate & vbCrLf & Strings.GetString(Strings.COPYRIGHT_NOTICE), MsgBoxStyle.Information, String.Format(Strings.GetString(Strings.ABOUT), Strings.GetString(Strings.APPLICATION_NAME)))
 
         Catch ex As Exception
             Utils.Log("mnuHelp_About_Click: " & ex.Message)
@@ -1271,7 +1269,7 @@ Public Class frmMain
             Me.Panel1.Controls.Add(Me.phoneControl)
 
             ' set form size
-            Me.myHeight = CInt(Me.Panel1.Height + Me.MenuStrip1.Height + (Me.borderWidth * 2) + Me.titlebarHeight)
+            Me.myHeight = Me.Panel1.Height + Me.MenuStrip1.Height + (Me.borderWidth * 2) + Me.titlebarHeight
 
             ' find form width
             Dim menuRight As Integer = 0
@@ -1282,10 +1280,10 @@ Public Class frmMain
             End If
 
             If Me.Panel1.Width < menuRight Then
-                Me.myWidth = CInt(menuRight + (Me.borderWidth * 2))
+                Me.myWidth = menuRight + (Me.borderWidth * 2)
                 Me.Panel1.Location = New Point(CInt(((menuRight - Me.Panel1.Width) / 2)), Me.MenuStrip1.Height)
             Else
-                Me.myWidth = CInt(Me.Panel1.Width + (Me.borderWidth * 2))
+                Me.myWidth = Me.Panel1.Width + (Me.borderWidth * 2)
                 Me.Panel1.Location = New Point(0, Me.MenuStrip1.Height)
             End If
             Me.Size = New Size(Me.myWidth, Me.myHeight)

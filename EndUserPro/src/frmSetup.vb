@@ -112,10 +112,8 @@ Public Class frmSetup
             ' height left after the client area and two borders. For example, widths 316 and 300
             ' give 8, and heights 400 and 362 give 400 - (362 + 16) = 22. Both must be known
             ' before AdjustLayout sizes the form around its client layout.
-            Dim tmpBorderWidth As Integer = (Me.Width - Me.ClientSize.Width) / 2
-            Dim tmpTitlebarHeight As Integer = Me.Height - (Me.ClientSize.Height + (tmpBorderWidth * 2))
-            borderWidth = tmpBorderWidth
-            titlebarHeight = tmpTitlebarHeight
+            borderWidth = (Me.Width - Me.ClientSize.Width) / 2
+            titlebarHeight = Me.Height - (Me.ClientSize.Height + (borderWidth * 2))
             AdjustLayout()
         Catch ex As Exception
             Utils.Log("frmSetup_Load: " & ex.Message)
@@ -266,13 +264,11 @@ Public Class frmSetup
             If Not (System.Net.IPAddress.TryParse(txtIP.Text, dummy)) Then
                 Dim hostEntry As IPHostEntry
                 Dim ipAddresses() As System.Net.IPAddress
-                Dim aliases As Array
                 Dim oldCursor As Windows.Forms.Cursor = Me.Cursor
                 Me.Cursor = Cursors.WaitCursor
                 Try
                     hostEntry = Dns.GetHostEntry(txtIP.Text)
                     Utils.Log("Resolving " & txtIP.Text & " to IP")
-                    aliases = hostEntry.Aliases
                     ipAddresses = hostEntry.AddressList
                     Utils.Log("Number of IP's resolved: " & ipAddresses.Length)
                     ' The first resolved address is used whatever its family. An empty list throws

@@ -442,10 +442,9 @@ Console.WriteLine("CRM.BaseName = " + crm.BaseName);
 Console.WriteLine("Master.BaseName = " + Localizer.rm.BaseName);
 
             // Get the controls and properties of the form
-            FieldInfo[] field_list = null;
             // DeclaredOnly means only fields of the concrete form type are visited. Controls
             // declared in a base form are reached only as their own user controls.
-            field_list = form.GetType().GetFields(BindingFlags.DeclaredOnly | BindingFlags.Instance | BindingFlags.NonPublic);
+            FieldInfo[] field_list = form.GetType().GetFields(BindingFlags.DeclaredOnly | BindingFlags.Instance | BindingFlags.NonPublic);
             List<ChangeInfo> infoList = new List<ChangeInfo>(field_list.Length + 1);
             //-- add the name of the form itself here.  Fields (controls) do not have a reference to the form otherwise
             infoList.Add(new ChangeInfo("$this", form, form.GetType()));
@@ -527,7 +526,7 @@ Console.WriteLine("Master.BaseName = " + Localizer.rm.BaseName);
                     else if (infoList[iInfo].Value is ListBox)
                     {
                         ListBox listBox = (ListBox)infoList[iInfo].Value;
-                        ReloadListBoxItems(listBox, crm); ;
+                        ReloadListBoxItems(listBox, crm);
                     }
                     else if (infoList[iInfo].Value is DomainUpDown)
                     {
@@ -675,12 +674,12 @@ Console.WriteLine("Master.BaseName = " + Localizer.rm.BaseName);
                     PropertyInfo oProp = infoList[iInfo].Type.GetProperty("Text", typeof(string));
                     if (oProp != null && oProp.CanWrite)
                     {
-                        string tempT = GetSafeString(infoList[iInfo], crm, "Text");
+                        GetSafeString(infoList[iInfo], crm, "Text");
                     }
                     oProp = infoList[iInfo].Type.GetProperty("HeaderText", typeof(string));
                     if (oProp != null && oProp.CanWrite)
                     {
-                        string tempT = GetSafeString(infoList[iInfo], crm, "HeaderText");
+                        GetSafeString(infoList[iInfo], crm, "HeaderText");
                     }
                     oProp = infoList[iInfo].Type.GetProperty("Font", typeof(Font));
                     if (oProp != null && oProp.CanWrite)
@@ -723,19 +722,19 @@ Console.WriteLine("Master.BaseName = " + Localizer.rm.BaseName);
                     {
                         if (infoList[i].Type == typeof(ToolTip))
                         {
-                            string tempT = GetSafeString(infoList[i], crm, "ToolTipTitle");
+                            GetSafeString(infoList[i], crm, "ToolTipTitle");
                         }
                         PropertyInfo oProp = infoList[i].Type.GetProperty("ToolTipText", typeof(string));
                         if (oProp != null && oProp.CanWrite)
                         {
-                            string tempT = GetSafeString(infoList[i], crm, "ToolTipText");
+                            GetSafeString(infoList[i], crm, "ToolTipText");
                         }
                     }
                     for (int i = 0; i < infoList.Count; i++)
                     {
                         if (infoList[i].Type.IsSubclassOf(typeof(Control)))
                         {
-                            string tempT = GetSafeString(infoList[i], crm, "ToolTip");
+                            GetSafeString(infoList[i], crm, "ToolTip");
                         }
                     }
                 }

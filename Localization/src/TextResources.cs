@@ -85,11 +85,6 @@ using System.Resources;
         public ContactXmlReader(ContactXML data)
         {
             tokens = new Hashtable();
-            string boldStyle = FontStyle.Bold.ToString();
-            string italicStyle = FontStyle.Italic.ToString();
-            string regularStyle = FontStyle.Regular.ToString();
-            string strikeoutStyle = FontStyle.Strikeout.ToString();
-            string underlineStyle = FontStyle.Underline.ToString();
 
             if (data.ContactItems != null) 
             {

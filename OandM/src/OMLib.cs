@@ -538,26 +538,17 @@ namespace OandM
         public int SetExtensionName(String extNo, String name)
         {
             int rc = (int)OMErrorCodes.ApiInside;
-            IntPtr Name = IntPtr.Zero;
-            IntPtr Wide = IntPtr.Zero;
             try
             {
                 if (name.Length > 6)
                 {
                     name = name.Substring(0, 6);
                 }
-                Name = Marshal.StringToHGlobalAnsi(name);
-                Wide = Marshal.StringToHGlobalUni(String.Empty);
                 rc = OM_SetExtensionName(mySetCallback, extNo, name, String.Empty);
             }
             catch (Exception ex)
             {
                 Log("SetExtensionName Error: " + ex.Message);
-            }
-            finally
-            {
-                Marshal.FreeHGlobal(Name);
-                Marshal.FreeHGlobal(Wide);
             }
             return rc;
 
@@ -676,8 +667,7 @@ namespace OandM
         }
         public int GetDssKeys(int dssNo)
         {
-            uint num = Convert.ToUInt32(dssNo);
-            return OM_GetDSSKeyAssignment(myDssCallback, num);
+            return OM_GetDSSKeyAssignment(myDssCallback, Convert.ToUInt32(dssNo));
         }
         /// <summary>
         /// Uses the same packing as SetProgrammableKeys, but with the DSS console number and KeyNo
@@ -726,8 +716,7 @@ namespace OandM
                     Marshal.StructureToPtr(item, data, true);
                     data = new IntPtr(data.ToInt64() + size);
                 }
-                uint dss = Convert.ToUInt32(dssNo);
-                rc = OM_SetDSSKeyAssignment(mySetCallback, dss, ptr, count);
+                rc = OM_SetDSSKeyAssignment(mySetCallback, Convert.ToUInt32(dssNo), ptr, count);
             }
             finally
             {
@@ -794,8 +783,7 @@ namespace OandM
                 Marshal.StructureToPtr(item, data, true);
                 data = new IntPtr(data.ToInt64() + size);
             }
-            uint iRingGrp = Convert.ToUInt32(ringGroup);
-            int rc = OM_SetIncomingGrpForACDGrp(mySetCallback, iRingGrp, ptr, count);
+            int rc = OM_SetIncomingGrpForACDGrp(mySetCallback, Convert.ToUInt32(ringGroup), ptr, count);
             Marshal.FreeHGlobal(ptr);
             return rc;
         }
@@ -991,13 +979,9 @@ namespace OandM
                     for (int loop = 0; loop<count; loop++)
                     {
                         item = (ServiceCodeListItem)Marshal.PtrToStructure(ptr, typeof(ServiceCodeListItem));
-                        Byte[] p = item.ProgNo;
-                        Byte[] s=item.ServiceCode;
-                        String ps = GetString(p);
-                        String ss = GetString(s);
                         ServiceCodeDef def = new ServiceCodeDef();
-                        def.ProgNo = ps;
-                        def.ServiceCode = ss;
+                        def.ProgNo = GetString(item.ProgNo);
+                        def.ServiceCode = GetString(item.ServiceCode);
                         codes.Add(def);
                         ptr = new IntPtr(ptr.ToInt64() + size);
                     }
@@ -1025,7 +1009,6 @@ namespace OandM
         private void TrunksProc(int rc, IntPtr trunks, uint count)
         {
             int[] trnks = new int[count];
-            int trunk = 0;
             trnks.Initialize();
 
             try
@@ -1036,8 +1019,7 @@ namespace OandM
                     IntPtr data = trunks;
                     for (int loop = 0; loop < count; loop++)
                     {
-                        trunk = Marshal.ReadInt32(data);
-                        trnks[loop] = trunk;
+                        trnks[loop] = Marshal.ReadInt32(data);
                         data = new IntPtr(data.ToInt64() + 4);
                     }
                 }
@@ -1182,8 +1164,6 @@ namespace OandM
         /// </summary>
         private void ExtNameProc(int rc, String extNo, String extName, String nameWide)
         {
-            String ext = String.Empty;
-            String name = String.Empty;
             try
             {
                 if (OnExtensionNameResult != null)
@@ -1207,24 +1187,16 @@ namespace OandM
                     ButtonDef def;
                     FunctionItem item = new FunctionItem();
                     IntPtr data = items;
-                    uint btnNo;
-                    Byte[] baName;
-                    Byte[] baData;
-                    Byte[] baNo;
                     // The stride is the packed size of 161 bytes that SetProgrammableKeys writes.
                     int size = Marshal.SizeOf(item);
                     for (int loop = 0; loop< count; loop++)
                     {
                         item = (FunctionItem)Marshal.PtrToStructure(data, typeof(FunctionItem));
-                        btnNo = item.ButtonNo;
-                        baName = item.FunctionName;
-                        baData = item.ExpansionData;
-                        baNo = item.FunctionNo;
                         def = new ButtonDef();
-                        def.ButtonNo = btnNo;
-                        def.FunctionName = GetString(baName);
-                        def.FunctionNo = GetString(baNo);
-                        def.ExpansionData = GetString(baData);
+                        def.ButtonNo = item.ButtonNo;
+                        def.FunctionName = GetString(item.FunctionName);
+                        def.FunctionNo = GetString(item.FunctionNo);
+                        def.ExpansionData = GetString(item.ExpansionData);
                         keys.Add(def);
                         data = new IntPtr(data.ToInt64() + size);
                     }
@@ -1255,18 +1227,14 @@ namespace OandM
                     TextMsgDef def;
                     TxtMsgItem item = new TxtMsgItem();
                     IntPtr data = items;
-                    uint txtNo;
-                    Byte[] baText;
                     // The stride is the packed size of 101 bytes that SetTextMessages writes.
                     int size = Marshal.SizeOf(item);
                     for (int loop = 0; loop < count; loop++)
                     {
                         item = (TxtMsgItem)Marshal.PtrToStructure(data, typeof(TxtMsgItem));
-                        txtNo = item.TxtNo;
-                        baText = item.TxtData;
                         def = new TextMsgDef();
-                        def.TxtNo = txtNo;
-                        def.TxtData = GetString(baText);
+                        def.TxtNo = item.TxtNo;
+                        def.TxtData = GetString(item.TxtData);
                         texts.Add(def);
                         data = new IntPtr(data.ToInt64() + size);
                     }
@@ -1297,24 +1265,16 @@ namespace OandM
                     ButtonDef def;
                     DSSKeyItem item = new DSSKeyItem();
                     IntPtr data = items;
-                    uint btnNo;
-                    Byte[] baName;
-                    Byte[] baData;
-                    Byte[] baNo;
                     // The stride here is the unrounded packed size of 161 bytes.
                     int size = Marshal.SizeOf(item);
                     for (int loop = 0; loop < count; loop++)
                     {
                         item = (DSSKeyItem)Marshal.PtrToStructure(data, typeof(DSSKeyItem));
-                        btnNo = item.KeyNo;
-                        baName = item.FunctionName;
-                        baData = item.ExpansionData;
-                        baNo = item.FunctionNo;
                         def = new ButtonDef();
-                        def.ButtonNo = btnNo;
-                        def.FunctionName = GetString(baName);
-                        def.FunctionNo = GetString(baNo);
-                        def.ExpansionData = GetString(baData);
+                        def.ButtonNo = item.KeyNo;
+                        def.FunctionName = GetString(item.FunctionName);
+                        def.FunctionNo = GetString(item.FunctionNo);
+                        def.ExpansionData = GetString(item.ExpansionData);
                         keys.Add(def);
                         data = new IntPtr(data.ToInt64() + size);
                     }
@@ -1378,10 +1338,8 @@ namespace OandM
         private void AcdAgentForGrpProc(int rc,String extNo, IntPtr items, uint count)
         {
             List<AcdModeDef> agents = new List<AcdModeDef>();
-            String ext = String.Empty;
             try
             {
-                ext = extNo;
                 if (rc == OM_OK)
                 {
                     AcdModeDef def;
@@ -1404,7 +1362,7 @@ namespace OandM
                 }
                 if (OnAgentGroupResult != null)
                 {
-                    OnAgentGroupResult(rc, ext, agents.ToArray());
+                    OnAgentGroupResult(rc, extNo, agents.ToArray());
                 }
             }
             catch (Exception ex)
@@ -1566,7 +1524,6 @@ namespace OandM
             List<String> fms = new List<string>();
             try
             {
-                String ext = extNo;
                 if (rc == OM_OK)
                 {
                     String num;
@@ -1585,7 +1542,7 @@ namespace OandM
                 }
                 if (OnFollowMeResult != null)
                 {
-                    OnFollowMeResult(rc, ext, fms.ToArray());
+                    OnFollowMeResult(rc, extNo, fms.ToArray());
                 }
             }
             catch (Exception ex)

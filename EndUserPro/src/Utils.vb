@@ -162,20 +162,20 @@ Module Utils
     End Sub
 
     Public Sub SavePreferences()
-        Dim keyCurrentlyCurrentUser As RegistryKey
+        Dim keyCurrentUser As RegistryKey
         Try
-            keyCurrentlyCurrentUser = Nothing
+            keyCurrentUser = Nothing
 
-            keyCurrentlyCurrentUser = Registry.CurrentUser.CreateSubKey(Constants.Constants.END_USER_PRO_SETTINGS_SUBKEY)
-            If Not keyCurrentlyCurrentUser Is Nothing Then
-                keyCurrentlyCurrentUser.SetValue(Constants.Constants.CULTURE_KEY, culture)
-                keyCurrentlyCurrentUser.SetValue(Constants.Constants.EXTENSION_KEY, ThisPhone.Extension)
-                keyCurrentlyCurrentUser.SetValue(Constants.Constants.OM_DEST_KEY, OM_Destination)
-                keyCurrentlyCurrentUser.SetValue(Constants.Constants.PASSWORD_KEY, Password)
-                keyCurrentlyCurrentUser.SetValue(Constants.Constants.PORT_KEY, Port)
-                keyCurrentlyCurrentUser.SetValue(Constants.Constants.CPU_IP_KEY, IPAddress)
-                keyCurrentlyCurrentUser.SetValue(Constants.Constants.USERID_KEY, UserID)
-                keyCurrentlyCurrentUser.Close()
+            keyCurrentUser = Registry.CurrentUser.CreateSubKey(Constants.Constants.END_USER_PRO_SETTINGS_SUBKEY)
+            If Not keyCurrentUser Is Nothing Then
+                keyCurrentUser.SetValue(Constants.Constants.CULTURE_KEY, culture)
+                keyCurrentUser.SetValue(Constants.Constants.EXTENSION_KEY, ThisPhone.Extension)
+                keyCurrentUser.SetValue(Constants.Constants.OM_DEST_KEY, OM_Destination)
+                keyCurrentUser.SetValue(Constants.Constants.PASSWORD_KEY, Password)
+                keyCurrentUser.SetValue(Constants.Constants.PORT_KEY, Port)
+                keyCurrentUser.SetValue(Constants.Constants.CPU_IP_KEY, IPAddress)
+                keyCurrentUser.SetValue(Constants.Constants.USERID_KEY, UserID)
+                keyCurrentUser.Close()
             End If
 
         Catch ex As Exception

@@ -314,17 +314,17 @@ Public Class LayoutUtils
             Const lBOX As Integer = 40
 
             If TypeOf ctrl Is RadioButton Then
-                Dim chk As RadioButton
-                chk = CType(ctrl, RadioButton)
-                If Not (chk.AutoSize) Then
+                Dim rdo As RadioButton
+                rdo = CType(ctrl, RadioButton)
+                If Not (rdo.AutoSize) Then
                     Dim sz As SizeF
-                    Using g As Graphics = chk.CreateGraphics
-                        sz = g.MeasureString(chk.Text, chk.Font)
+                    Using g As Graphics = rdo.CreateGraphics
+                        sz = g.MeasureString(rdo.Text, rdo.Font)
                     End Using
                     ' This is the same sum as for check boxes, so 80 pixels of text gives 140.
                     textWidth = CInt((sz.Width * 1.25) + lBOX)
-                    If chk.Width < textWidth Then
-                        chk.Width = textWidth
+                    If rdo.Width < textWidth Then
+                        rdo.Width = textWidth
                     End If
                 End If
             End If

@@ -568,7 +568,7 @@ namespace OandM
             FunctionItem item = new FunctionItem();
             IntPtr data;
             IntPtr ptr;
-            Byte[] ptrData;
+            Byte[] nameData;
             Byte[] expData;
             Byte[] numData;
 
@@ -595,8 +595,8 @@ namespace OandM
                         // The UTF-8 bytes must fit the field width (128, 25 and 4 bytes). A longer
                         // value makes CopyTo throw ArgumentException, and that exception is not caught
                         // here. Null or empty strings leave the field all zero.
-                        ptrData = Encoding.UTF8.GetBytes(keys[loop].FunctionName);
-                        ptrData.CopyTo(item.FunctionName, 0);
+                        nameData = Encoding.UTF8.GetBytes(keys[loop].FunctionName);
+                        nameData.CopyTo(item.FunctionName, 0);
                     }
                     if (!String.IsNullOrEmpty(keys[loop].ExpansionData))
                     {
@@ -632,7 +632,7 @@ namespace OandM
         public int SetTextMessages(TextMsgDef[] msgs)
         {
             int rc = 0;
-            Byte[] ptrData;
+            Byte[] textData;
             IntPtr ptr = IntPtr.Zero;
             try
             {
@@ -648,8 +648,8 @@ namespace OandM
                     item.TxtNo = msgs[loop].TxtNo;
                     item.TxtData = new byte[OM_STR_TXTDATA];
                     Array.Clear(item.TxtData, 0, item.TxtData.Length);
-                    ptrData = Encoding.UTF8.GetBytes(msgs[loop].TxtData);
-                    ptrData.CopyTo(item.TxtData, 0);
+                    textData = Encoding.UTF8.GetBytes(msgs[loop].TxtData);
+                    textData.CopyTo(item.TxtData, 0);
                     Marshal.StructureToPtr(item, data, true);
                     data = new IntPtr(data.ToInt64() + size);
                 }
